@@ -10,7 +10,7 @@ Imports Foxtable.Print
 Imports System.Drawing.Printing
 Imports Gt = Foxtable.OO_00oOO
 
-Public Module UserCode
+Partial Public Module UserCode
 
     Public Sub APJ4nyGJwlwtYlPBt(ByVal e As Foxtable.ControlEventArgs )
         ' Fills the list with currency names from 货币类型, ordered by _SortKey.
