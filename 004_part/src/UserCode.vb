@@ -49,4 +49,17 @@ Public Module UserCode
         '屏蔽右键菜单
         e.Cancel = True
     End Sub
+
+    Public Sub AfterOpenProject()
+        '项目打开、数据表加载完毕后：初始化全局变量，连接系统数据库，设置标题、菜单和主题
+        Functions.Execute("设置全局变量初始值")
+        If Functions.Execute("连接到打开的数据库文件", SysDBConnectName, ProjectPath & SysDBFileName, "") = True Then
+            Vars("AppDBConnectName") = SysDBConnectName
+        End If
+        Vars("MemoSaveFileName") = System.IO.Path.GetTempFileName()
+        Functions.Execute("设置标题和菜单设置")
+        Functions.Execute("设置界面主题")
+        InitNotifyIcon()
+        Forms("系统导航窗口").Show()
+    End Sub
 End Module

@@ -1,7 +1,8 @@
 Public Class FunctionTests
     <Fact>
     Sub ChineseCharacterCheckFindsAHanCharacter()
-        Assert.True(UserCode.AXIvpKdPAytX8CHIO(New Object() {"abc中"}))
-        Assert.False(UserCode.AXIvpKdPAytX8CHIO(New Object() {"abc"}))
+        TestProject.Open()
+        Assert.True(Functions.Execute("检查是否有中文字符函数", "abc中"))
+        Assert.False(Functions.Execute("检查是否有中文字符函数", "abc"))
     End Sub
 End Class

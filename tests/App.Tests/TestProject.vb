@@ -1,0 +1,32 @@
+''' <summary>Opens a copy of project/ once, through the host, as the program's start does.</summary>
+Public Module TestProject
+    Private _opened As Boolean
+
+    Public Sub Open()
+        If _opened Then Return
+        _opened = True
+        Environment.SetEnvironmentVariable("FOXTABLE_NO_SHELL", "1")
+        Dim dir = AppDomain.CurrentDomain.BaseDirectory
+        While Not IO.File.Exists(IO.Path.Combine(dir, "project", "project.xml"))
+            dir = IO.Path.GetDirectoryName(dir.TrimEnd(IO.Path.DirectorySeparatorChar))
+        End While
+        Dim copy = IO.Path.Combine(IO.Path.GetTempPath(), "project-" & Guid.NewGuid().ToString("N"))
+        CopyFolder(IO.Path.Combine(dir, "project"), copy)
+        Host.Open(copy)
+    End Sub
+
+    ''' <summary>Clicks a control as the mouse does.</summary>
+    Public Sub Click(c As System.Windows.Forms.Control)
+        GetType(System.Windows.Forms.Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, New Object() {EventArgs.Empty})
+    End Sub
+
+    Private Sub CopyFolder(source As String, target As String)
+        IO.Directory.CreateDirectory(target)
+        For Each f In IO.Directory.GetFiles(source)
+            If Not f.EndsWith(".db") AndAlso Not f.EndsWith(".mdb") Then IO.File.Copy(f, IO.Path.Combine(target, IO.Path.GetFileName(f)))
+        Next
+        For Each d In IO.Directory.GetDirectories(source)
+            CopyFolder(d, IO.Path.Combine(target, IO.Path.GetFileName(d)))
+        Next
+    End Sub
+End Module
