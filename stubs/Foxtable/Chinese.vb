@@ -26,7 +26,7 @@ Namespace Foxtable
     End Module
 
     ''' <summary>A date of the Chinese lunar calendar.</summary>
-    Public Class Lunar
+    Partial Public Class Lunar
         Private Shared ReadOnly Calendar As New System.Globalization.ChineseLunisolarCalendar()
         Public ReadOnly Property Year As Integer
         Public ReadOnly Property Month As Integer

@@ -5,7 +5,7 @@ Imports Mono.Data.Sqlite
 
 Namespace Foxtable
 
-    Public Class ConnectionCollection
+    Partial Public Class ConnectionCollection
         Private ReadOnly _map As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
 
         Public Function Contains(name As String) As Boolean
@@ -62,7 +62,7 @@ Namespace Foxtable
     End Class
 
     ''' <summary>An SQL command on a named connection; {表名} is replaced by the quoted table name.</summary>
-    Public Class SQLCommand
+    Partial Public Class SQLCommand
         Public Property ConnectionName As String = ""
         Public Property CommandText As String = ""
 
@@ -108,7 +108,7 @@ Namespace Foxtable
     End Enum
 
     ''' <summary>The data tables that are loaded, and those the project defines but has not loaded yet.</summary>
-    Public Class DataTableCollection
+    Partial Public Class DataTableCollection
         Implements IEnumerable(Of DataTable)
         Private ReadOnly _loaded As New List(Of DataTable)
 
@@ -157,7 +157,7 @@ Namespace Foxtable
         End Function
     End Class
 
-    Public Class DataTable
+    Partial Public Class DataTable
         Public ReadOnly Property Name As String
         Public Property ConnectionName As String
         Public Property LoadFilter As String = ""
@@ -435,7 +435,7 @@ Namespace Foxtable
         End Sub
     End Class
 
-    Public Class DataRows
+    Partial Public Class DataRows
         Implements IEnumerable(Of DataRow)
         Private ReadOnly _table As DataTable
         Sub New(table As DataTable)
@@ -484,7 +484,7 @@ Namespace Foxtable
         End Function
     End Class
 
-    Public Class DataRow
+    Partial Public Class DataRow
         Public ReadOnly Property DataTable As DataTable
         Public ReadOnly Property Base As System.Data.DataRow
 
@@ -552,7 +552,7 @@ Namespace Foxtable
         End Sub
     End Class
 
-    Public Class DataCols
+    Partial Public Class DataCols
         Implements IEnumerable(Of DataCol)
         Private ReadOnly _table As DataTable
         Sub New(table As DataTable)
@@ -580,7 +580,7 @@ Namespace Foxtable
         End Function
     End Class
 
-    Public Class DataCol
+    Partial Public Class DataCol
         Public ReadOnly Property Base As DataColumn
         Sub New(c As DataColumn)
             Base = c
@@ -613,7 +613,7 @@ Namespace Foxtable
     End Class
 
     ''' <summary>Builds an in-memory table to be shown through Table.DataSource.</summary>
-    Public Class DataTableBuilder
+    Partial Public Class DataTableBuilder
         Private ReadOnly _t As System.Data.DataTable
         Sub New(tableName As String)
             _t = New System.Data.DataTable(tableName)
@@ -630,7 +630,7 @@ Namespace Foxtable
         End Function
     End Class
 
-    Public Class CellStyle
+    Partial Public Class CellStyle
         Public Property BackColor As System.Drawing.Color
         Public Property ForeColor As System.Drawing.Color
         Public Property BorderColor As System.Drawing.Color

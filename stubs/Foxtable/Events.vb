@@ -1,7 +1,7 @@
 ' Stand-in for the host's event-argument classes, handed to the project's event handlers.
 Namespace Foxtable
 
-    Public Class ControlEventArgs
+    Partial Public Class ControlEventArgs
         Inherits EventArgs
         Public ReadOnly Property Form As WinForm.Form
         Public ReadOnly Property Sender As Object
@@ -11,7 +11,7 @@ Namespace Foxtable
         End Sub
     End Class
 
-    Public Class ControlKeyEventArgs
+    Partial Public Class ControlKeyEventArgs
         Inherits ControlEventArgs
         Public ReadOnly Property KeyCode As System.Windows.Forms.Keys
         Sub New(form As WinForm.Form, sender As Object, keyCode As System.Windows.Forms.Keys)
@@ -20,7 +20,7 @@ Namespace Foxtable
         End Sub
     End Class
 
-    Public Class ControlMouseEventArgs
+    Partial Public Class ControlMouseEventArgs
         Inherits ControlEventArgs
         Public ReadOnly Property Button As System.Windows.Forms.MouseButtons
         Public ReadOnly Property X As Integer
@@ -33,7 +33,7 @@ Namespace Foxtable
         End Sub
     End Class
 
-    Public Class FormEventArgs
+    Partial Public Class FormEventArgs
         Inherits EventArgs
         Public ReadOnly Property Form As WinForm.Form
         Sub New(form As WinForm.Form)
@@ -41,14 +41,14 @@ Namespace Foxtable
         End Sub
     End Class
 
-    Public Class ListViewRowEventArgs
+    Partial Public Class ListViewRowEventArgs
         Inherits FormEventArgs
         Sub New(form As WinForm.Form)
             MyBase.New(form)
         End Sub
     End Class
 
-    Public Class TreeViewEventArgs
+    Partial Public Class TreeViewEventArgs
         Inherits ControlEventArgs
         Public ReadOnly Property Node As WinForm.TreeNode
         Sub New(form As WinForm.Form, sender As Object, node As WinForm.TreeNode)
@@ -57,7 +57,7 @@ Namespace Foxtable
         End Sub
     End Class
 
-    Public Class BeforeLoadInnerTableEventArgs
+    Partial Public Class BeforeLoadInnerTableEventArgs
         Inherits EventArgs
         Public ReadOnly Property DataTableName As String
         Public Property Cancel As Boolean
@@ -66,19 +66,19 @@ Namespace Foxtable
         End Sub
     End Class
 
-    Public Class BeforeLoadOuterTableEventArgs
+    Partial Public Class BeforeLoadOuterTableEventArgs
         Inherits BeforeLoadInnerTableEventArgs
         Sub New(name As String)
             MyBase.New(name)
         End Sub
     End Class
 
-    Public Class BeforeShowContextMenuEventArgs
+    Partial Public Class BeforeShowContextMenuEventArgs
         Inherits EventArgs
         Public Property Cancel As Boolean
     End Class
 
-    Public Class TableEventArgs
+    Partial Public Class TableEventArgs
         Inherits EventArgs
         Public ReadOnly Property Table As Table
         Sub New(table As Table)
@@ -86,7 +86,7 @@ Namespace Foxtable
         End Sub
     End Class
 
-    Public Class RowColEventArgs
+    Partial Public Class RowColEventArgs
         Inherits TableEventArgs
         Public Property Cancel As Boolean
         Sub New(table As Table)
@@ -94,14 +94,14 @@ Namespace Foxtable
         End Sub
     End Class
 
-    Public Class CellClickEventArgs
+    Partial Public Class CellClickEventArgs
         Inherits TableEventArgs
         Sub New(table As Table)
             MyBase.New(table)
         End Sub
     End Class
 
-    Public Class DataColEventArgs
+    Partial Public Class DataColEventArgs
         Inherits EventArgs
         Public ReadOnly Property DataTable As DataTable
         Public ReadOnly Property DataRow As DataRow
@@ -114,7 +114,7 @@ Namespace Foxtable
     End Class
 
     ''' <summary>Key arguments of a grid or editor; SuppressKeyPress goes back to the control.</summary>
-    Public Class KeyEventArgs
+    Partial Public Class KeyEventArgs
         Inherits System.Windows.Forms.KeyEventArgs
         Public ReadOnly Property Table As Table
         Sub New(e As System.Windows.Forms.KeyEventArgs, Optional table As Table = Nothing)

@@ -4,7 +4,7 @@ Imports System.Windows.Forms
 
 Namespace Foxtable
 
-    Public Module OO_00oOO
+    Partial Public Module OO_00oOO
         Public ReadOnly Property Forms As FormCollection
             Get
                 Return Host.Forms
@@ -107,7 +107,7 @@ Namespace Foxtable
     End Module
 
     ''' <summary>The project's global variables.</summary>
-    Public Class VarCollection
+    Partial Public Class VarCollection
         Private ReadOnly _values As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
         Private ReadOnly _types As New Dictionary(Of String, Type)(StringComparer.OrdinalIgnoreCase)
 
@@ -143,7 +143,7 @@ Namespace Foxtable
     End Class
 
     ''' <summary>The project's named functions (the name table of the project definition).</summary>
-    Public Class FunctionCollection
+    Partial Public Class FunctionCollection
         Friend ReadOnly Table As New Dictionary(Of String, Reflection.MethodInfo)(StringComparer.OrdinalIgnoreCase)
 
         Public Function Execute(name As String, ParamArray args() As Object) As Object
@@ -162,7 +162,7 @@ Namespace Foxtable
         End Function
     End Class
 
-    Public Class FileSystem
+    Partial Public Class FileSystem
         Public Function FileExists(path As String) As Boolean
             Return System.IO.File.Exists(path)
         End Function
@@ -182,7 +182,7 @@ Namespace Foxtable
         End Sub
     End Class
 
-    Public Class Rand
+    Partial Public Class Rand
         Private Shared ReadOnly _random As New Random()
         Private Const Letters As String = "ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz0123456789"
         Public Shared Function NextString(length As Integer) As String
@@ -195,7 +195,7 @@ Namespace Foxtable
     End Class
 
     ''' <summary>Opens a file or URL with the program the desktop associates with it.</summary>
-    Public Class Process
+    Partial Public Class Process
         Public Property FileName As String
         Public Property File As String
             Get
@@ -215,7 +215,7 @@ Namespace Foxtable
         End Sub
     End Class
 
-    Public Class SystemInfo
+    Partial Public Class SystemInfo
         Public ReadOnly Property ScreenWidth As Integer
             Get
                 Return Screen.PrimaryScreen.Bounds.Width
@@ -228,11 +228,11 @@ Namespace Foxtable
         End Property
     End Class
 
-    Public Class SystemCommands
+    Partial Public Class SystemCommands
         Public ReadOnly Property Project As New ProjectCommands()
     End Class
 
-    Public Class ProjectCommands
+    Partial Public Class ProjectCommands
         ''' <summary>Shows the project's own menu (the project's tables and forms).</summary>
         Public Sub OpenUserMenu()
             Host.MainForm.ShowUserMenu(True)
@@ -246,18 +246,18 @@ Namespace Foxtable
         End Sub
     End Class
 
-    Public Class AppMenu
+    Partial Public Class AppMenu
         Public ReadOnly Property BottomItems As New List(Of Object)
         Public ReadOnly Property RightItems As New List(Of Object)
         Public Property DropdownWidth As Integer
         Public Property Visible As Boolean = True
     End Class
 
-    Public Class QuickAccessToolbar
+    Partial Public Class QuickAccessToolbar
         Public Property Visible As Boolean = True
     End Class
 
-    Public Class ChineseFunctions
+    Partial Public Class ChineseFunctions
         Public Function GetPY(text As String, initialsOnly As Boolean) As String
             Return Pinyin.Initials(text)
         End Function
@@ -265,7 +265,7 @@ Namespace Foxtable
 End Namespace
 
 Namespace Foxtable.RibbonMenu
-    Public Class StatusBar
+    Partial Public Class StatusBar
         Public Shared Property Message3 As String
             Get
                 Return Host.MainForm.StatusMessage
@@ -276,7 +276,7 @@ Namespace Foxtable.RibbonMenu
         End Property
     End Class
 
-    Public Class ContextMenuCollection
+    Partial Public Class ContextMenuCollection
         Implements IEnumerable(Of ContextMenu)
         Friend ReadOnly List As New List(Of ContextMenu)
         Default Public ReadOnly Property Item(name As String) As ContextMenu
@@ -298,7 +298,7 @@ Namespace Foxtable.RibbonMenu
     End Class
 
     ''' <summary>A context menu of the project, shown by the code on a control.</summary>
-    Public Class ContextMenu
+    Partial Public Class ContextMenu
         Public ReadOnly Property Name As String
         Friend ReadOnly Strip As New ContextMenuStrip()
         Sub New(name As String, items As IEnumerable(Of String))
@@ -318,7 +318,7 @@ Namespace Foxtable.RibbonMenu
         End Sub
     End Class
 
-    Public Class ContextCommand
+    Partial Public Class ContextCommand
         Friend ReadOnly Item As ToolStripMenuItem
         Sub New(item As ToolStripMenuItem)
             Me.Item = item

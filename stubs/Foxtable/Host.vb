@@ -7,7 +7,7 @@ Imports Mono.Data.Sqlite
 
 Namespace Foxtable
 
-    Public Class Host
+    Partial Public Class Host
         Public Shared Property ProjectPath As String
         Public Shared Property Project As ProjectDef
         Public Shared ReadOnly Property Forms As New FormCollection()

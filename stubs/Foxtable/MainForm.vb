@@ -4,7 +4,7 @@ Imports System.Windows.Forms
 
 Namespace Foxtable
 
-    Public Class MainWindow
+    Partial Public Class MainWindow
         Inherits System.Windows.Forms.Form
         Public ReadOnly Property ApplicationMenu As New AppMenu()
         Public ReadOnly Property QAT As New QuickAccessToolbar()

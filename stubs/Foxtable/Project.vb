@@ -6,13 +6,13 @@ Imports SWF = System.Windows.Forms
 
 Namespace Foxtable
 
-    Public Class TableDef
+    Partial Public Class TableDef
         Public Property Name As String
         Public Property Connection As String = ""
         Public Property Events As String = ""
     End Class
 
-    Public Class ProjectDef
+    Partial Public Class ProjectDef
         Public ReadOnly Property Folder As String
         Public ReadOnly Property Parts As New List(Of String)
         Public ReadOnly Property Connections As New Dictionary(Of String, String)

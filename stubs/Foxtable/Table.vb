@@ -4,7 +4,7 @@ Imports System.Windows.Forms
 
 Namespace Foxtable
 
-    Public Class TableCollection
+    Partial Public Class TableCollection
         Implements IEnumerable(Of Table)
         Private ReadOnly _list As New List(Of Table)
 
@@ -42,7 +42,7 @@ Namespace Foxtable
         End Function
     End Class
 
-    Public Class Table
+    Partial Public Class Table
         Public ReadOnly Property Name As String
         Private _dataTable As DataTable
         Friend ReadOnly Source As New BindingSource()
@@ -316,7 +316,7 @@ Namespace Foxtable
         End Sub
     End Class
 
-    Public Class Rows
+    Partial Public Class Rows
         Implements IEnumerable(Of Row)
         Private ReadOnly _table As Table
         Sub New(table As Table)
@@ -340,7 +340,7 @@ Namespace Foxtable
         End Function
     End Class
 
-    Public Class Row
+    Partial Public Class Row
         Public ReadOnly Property Table As Table
         Public ReadOnly Property DataRow As DataRow
         Sub New(table As Table, row As DataRow)
@@ -381,7 +381,7 @@ Namespace Foxtable
         End Function
     End Class
 
-    Public Class Cols
+    Partial Public Class Cols
         Implements IEnumerable(Of Col)
         Private ReadOnly _table As Table
         Sub New(table As Table)
@@ -411,7 +411,7 @@ Namespace Foxtable
         End Function
     End Class
 
-    Public Class Col
+    Partial Public Class Col
         Private ReadOnly _table As Table
         Public ReadOnly Property Name As String
         Sub New(table As Table, name As String)
@@ -487,14 +487,14 @@ Namespace Foxtable
     End Class
 
     ''' <summary>Maps cell values to images of the project's image folder.</summary>
-    Public Class ImageMap
+    Partial Public Class ImageMap
         Friend ReadOnly Map As New Dictionary(Of String, String)
         Public Sub Add(value As String, imageFile As String)
             Map(value) = imageFile
         End Sub
     End Class
 
-    Public Class PrintInfo
+    Partial Public Class PrintInfo
         Public Property Title As String = ""
         Public Property SubTitle As String = ""
         Public Property PageFooter As String = ""
@@ -512,18 +512,18 @@ Namespace Foxtable
         Min
     End Enum
 
-    Public Class SubtotalGroup
+    Partial Public Class SubtotalGroup
         Public Property Aggregate As AggregateEnum
         Public Property GroupOn As String = ""
         Public Property TotalOn As String = ""
         Public Property Caption As String = ""
     End Class
 
-    Public Class SubtotalGroups
+    Partial Public Class SubtotalGroups
         Inherits List(Of SubtotalGroup)
     End Class
 
-    Public Class SaveExcelFlags
+    Partial Public Class SaveExcelFlags
         Public Property RowNumber As Boolean
         Public Property CellStyle As Boolean
         Public Property VisibleOnly As Boolean

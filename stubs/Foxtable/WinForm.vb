@@ -6,7 +6,7 @@ Imports SWF = System.Windows.Forms
 
 Namespace Foxtable
 
-    Public Class FormCollection
+    Partial Public Class FormCollection
         Implements IEnumerable(Of WinForm.Form)
         Private ReadOnly _forms As New Dictionary(Of String, WinForm.Form)(StringComparer.OrdinalIgnoreCase)
 
@@ -36,7 +36,7 @@ End Namespace
 
 Namespace Foxtable.WinForm
 
-    Public Class Form
+    Partial Public Class Form
         Public ReadOnly Property Name As String
         Private ReadOnly _def As XElement
         Private _base As SWF.Form
@@ -150,7 +150,7 @@ Namespace Foxtable.WinForm
         End Function
     End Class
 
-    Public Class ControlCollection
+    Partial Public Class ControlCollection
         Implements IEnumerable(Of Control)
         Private ReadOnly _map As Dictionary(Of String, Control)
         Sub New(map As Dictionary(Of String, Control))
@@ -174,7 +174,7 @@ Namespace Foxtable.WinForm
     End Class
 
     ''' <summary>A control of a form: a WinForms control with the members the project's code uses.</summary>
-    Public Class Control
+    Partial Public Class Control
         Public ReadOnly Property Name As String
         Public ReadOnly Property Form As Form
         Public ReadOnly Property BaseControl As SWF.Control
@@ -303,7 +303,7 @@ Namespace Foxtable.WinForm
         End Function
     End Class
 
-    Public Class Button
+    Partial Public Class Button
         Inherits Control
         Sub New(form As Form, name As String, base As SWF.Control)
             MyBase.New(form, name, base)
@@ -314,14 +314,14 @@ Namespace Foxtable.WinForm
         End Sub
     End Class
 
-    Public Class Label
+    Partial Public Class Label
         Inherits Control
         Sub New(form As Form, name As String, base As SWF.Control)
             MyBase.New(form, name, base)
         End Sub
     End Class
 
-    Public Class CheckBox
+    Partial Public Class CheckBox
         Inherits Control
         Sub New(form As Form, name As String, base As SWF.CheckBox)
             MyBase.New(form, name, base)
@@ -351,7 +351,7 @@ Namespace Foxtable.WinForm
         End Sub
     End Class
 
-    Public Class TextBox
+    Partial Public Class TextBox
         Inherits Control
         Sub New(form As Form, name As String, base As SWF.TextBox)
             MyBase.New(form, name, base)
@@ -401,7 +401,7 @@ Namespace Foxtable.WinForm
         End Sub
     End Class
 
-    Public Class ComboBox
+    Partial Public Class ComboBox
         Inherits Control
         Sub New(form As Form, name As String, base As SWF.ComboBox)
             MyBase.New(form, name, base)
@@ -470,7 +470,7 @@ Namespace Foxtable.WinForm
         End Sub
     End Class
 
-    Public Class DateTimePicker
+    Partial Public Class DateTimePicker
         Inherits Control
         Private _empty As Boolean = True
         Sub New(form As Form, name As String, base As SWF.DateTimePicker)
@@ -521,14 +521,14 @@ Namespace Foxtable.WinForm
         End Sub
     End Class
 
-    Public Class Panel
+    Partial Public Class Panel
         Inherits Control
         Sub New(form As Form, name As String, base As SWF.Control)
             MyBase.New(form, name, base)
         End Sub
     End Class
 
-    Public Class SplitContainer
+    Partial Public Class SplitContainer
         Inherits Control
         Public ReadOnly Property Panel1 As Panel
         Public ReadOnly Property Panel2 As Panel
@@ -551,7 +551,7 @@ Namespace Foxtable.WinForm
     End Class
 
     ''' <summary>A table control: a grid showing a Table of the project.</summary>
-    Public Class TableControl
+    Partial Public Class TableControl
         Inherits Control
         Public ReadOnly Property Table As Table
         Sub New(form As Form, name As String, table As Table)
@@ -560,7 +560,7 @@ Namespace Foxtable.WinForm
         End Sub
     End Class
 
-    Public Class RecordGrid
+    Partial Public Class RecordGrid
         Inherits Control
         Public ReadOnly Property Table As Table
         Sub New(form As Form, name As String, table As Table)
@@ -570,7 +570,7 @@ Namespace Foxtable.WinForm
     End Class
 
     ''' <summary>A chart; printing hands it to the print preview of its picture.</summary>
-    Public Class Chart
+    Partial Public Class Chart
         Inherits Control
         Sub New(form As Form, name As String, base As SWF.Control)
             MyBase.New(form, name, base)
@@ -580,7 +580,7 @@ Namespace Foxtable.WinForm
         End Sub
     End Class
 
-    Public Class TabControl
+    Partial Public Class TabControl
         Inherits Control
         Sub New(form As Form, name As String, base As C1.Win.C1Command.C1DockingTab)
             MyBase.New(form, name, base)
@@ -610,7 +610,7 @@ Namespace Foxtable.WinForm
         End Property
     End Class
 
-    Public Class TabPages
+    Partial Public Class TabPages
         Private ReadOnly _tabs As SWF.TabControl
         Sub New(tabs As SWF.TabControl)
             _tabs = tabs
@@ -640,7 +640,7 @@ Namespace Foxtable.WinForm
         End Function
     End Class
 
-    Public Class TabPage
+    Partial Public Class TabPage
         Inherits C1.Win.C1Command.C1DockingTabPage
         Private _image As System.Drawing.Image
         Public Property Image As System.Drawing.Image
@@ -656,7 +656,7 @@ Namespace Foxtable.WinForm
         End Sub
     End Class
 
-    Public Class TreeView
+    Partial Public Class TreeView
         Inherits Control
         Sub New(form As Form, name As String, base As SWF.TreeView)
             MyBase.New(form, name, base)
@@ -684,7 +684,7 @@ Namespace Foxtable.WinForm
         End Property
     End Class
 
-    Public Class TreeNodes
+    Partial Public Class TreeNodes
         Implements IEnumerable(Of TreeNode)
         Private ReadOnly _nodes As SWF.TreeNodeCollection
         Sub New(nodes As SWF.TreeNodeCollection)
@@ -718,7 +718,7 @@ Namespace Foxtable.WinForm
         End Function
     End Class
 
-    Public Class TreeNode
+    Partial Public Class TreeNode
         Public ReadOnly Property Base As SWF.TreeNode
         Private Sub New(n As SWF.TreeNode)
             Base = n
@@ -811,7 +811,7 @@ Namespace Foxtable.WinForm
         End Sub
     End Class
 
-    Public Class ListView
+    Partial Public Class ListView
         Inherits Control
         Sub New(form As Form, name As String, base As SWF.ListView)
             MyBase.New(form, name, base)
@@ -866,7 +866,7 @@ Namespace Foxtable.WinForm
         End Property
     End Class
 
-    Public Class ListViewGroups
+    Partial Public Class ListViewGroups
         Private ReadOnly _owner As ListView
         Sub New(owner As ListView)
             _owner = owner
@@ -886,7 +886,7 @@ Namespace Foxtable.WinForm
         End Property
     End Class
 
-    Public Class ListViewGroup
+    Partial Public Class ListViewGroup
         Friend ReadOnly Base As SWF.ListViewGroup
         Sub New(g As SWF.ListViewGroup)
             Base = g
@@ -909,7 +909,7 @@ Namespace Foxtable.WinForm
         End Property
     End Class
 
-    Public Class ListViewColumns
+    Partial Public Class ListViewColumns
         Private ReadOnly _owner As ListView
         Sub New(owner As ListView)
             _owner = owner
@@ -934,7 +934,7 @@ Namespace Foxtable.WinForm
         End Sub
     End Class
 
-    Public Class ListViewColumn
+    Partial Public Class ListViewColumn
         Friend ReadOnly Base As ColumnHeader
         Sub New(c As ColumnHeader)
             Base = c
@@ -973,7 +973,7 @@ Namespace Foxtable.WinForm
         End Property
     End Class
 
-    Public Class ListViewRows
+    Partial Public Class ListViewRows
         Implements IEnumerable(Of ListViewRow)
         Private ReadOnly _owner As ListView
         Sub New(owner As ListView)
@@ -1005,7 +1005,7 @@ Namespace Foxtable.WinForm
         End Function
     End Class
 
-    Public Class ListViewRow
+    Partial Public Class ListViewRow
         Private ReadOnly _owner As ListView
         Public ReadOnly Property Base As SWF.ListViewItem
         Public Property Tag As Object
