@@ -18,7 +18,6 @@ namespace C1.Win.C1InputPanel
     using C1.Util;
     using C1.Win.C1SuperTooltip;
     using C1.Win.C1InputPanel.Localization;
-    using Design = System.ComponentModel.Design;
 
 #endregion
 
@@ -300,7 +299,7 @@ namespace C1.Win.C1InputPanel
             // Any exception is held until after EndUpdate. Without this, a failed load would leave
             // the update count raised and the panel would never repaint or restyle again.
             Exception ex = null;
-            Design.DesignerTransaction transaction = null;
+            System.ComponentModel.Design.DesignerTransaction transaction = null;
 
             // The panel is suspended for the whole load. Each property setter below may call
             // ReapplyTheme, and those calls return early until EndUpdate at the end does a single
@@ -313,7 +312,7 @@ namespace C1.Win.C1InputPanel
             ISite site = this.Site;
             if (site != null)
             {
-                Design.IDesignerHost host = (Design.IDesignerHost)site.GetService(typeof(Design.IDesignerHost));
+                System.ComponentModel.Design.IDesignerHost host = (System.ComponentModel.Design.IDesignerHost)site.GetService(typeof(System.ComponentModel.Design.IDesignerHost));
 
                 if (host != null)
                 {

@@ -2,7 +2,6 @@ using System;
 
 namespace C1.Win.C1InputPanel
 {
-	using XStyleSet = InputTheme.ButtonStyles;
 
 	internal class InputButtonElement : InputBaseButtonElement
 	{

@@ -138,7 +138,7 @@ namespace C1.Win.C1InputPanel
 			}
 			else
 			{
-				TextAlign = HorizontalAlignment.Left;
+				TextAlign = System.Windows.Forms.HorizontalAlignment.Left;
 			}
 			CueBanner = InputUtil.Read(node, "cueBanner", string.Empty);
 			val = InputUtil.Read(node, "mismatchValueErrorText", string.Empty);
@@ -186,7 +186,7 @@ namespace C1.Win.C1InputPanel
 			InputUtil.Write(writer, "formattingEnabled", FormattingEnabled, false);
 			InputUtil.Write(writer, "updateListPosition", UpdateListPosition, true);
 			InputUtil.Write(writer, "readOnly", ReadOnly, false);
-			if (TextAlign != HorizontalAlignment.Left)
+			if (TextAlign != System.Windows.Forms.HorizontalAlignment.Left)
 				writer.WriteAttributeString("textAlign", TextAlign.ToString());
 			InputUtil.Write(writer, "cueBanner", CueBanner, string.Empty);
 			if (ShouldSerializeMismatchValueErrorText())
@@ -1083,7 +1083,7 @@ namespace C1.Win.C1InputPanel
 		//------------------------------------------------------------------------------
 		[
 			C1Description("InputComboBox.TextAlign", "Specifies how text is aligned in the InputComboBox."),
-			DefaultValue(HorizontalAlignment.Left),
+			DefaultValue(System.Windows.Forms.HorizontalAlignment.Left),
 			Localizable(true),
 			C1Category("Appearance"),
 		]

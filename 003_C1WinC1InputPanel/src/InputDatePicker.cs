@@ -76,7 +76,7 @@ namespace C1.Win.C1InputPanel
             {
                 // An absent attribute means Left, because Save omits the attribute when the
                 // alignment is Left.
-                TextAlign = HorizontalAlignment.Left;
+                TextAlign = System.Windows.Forms.HorizontalAlignment.Left;
             }
             // cueBanner
             CueBanner = InputUtil.Read(node, "cueBanner", string.Empty);
@@ -101,7 +101,7 @@ namespace C1.Win.C1InputPanel
             InputUtil.Write(writer, "showToday", ShowToday, true);
             InputUtil.Write(writer, "readOnly", ReadOnly, false);
             // textAlign
-            if (TextAlign != HorizontalAlignment.Left) writer.WriteAttributeString("textAlign", TextAlign.ToString());
+            if (TextAlign != System.Windows.Forms.HorizontalAlignment.Left) writer.WriteAttributeString("textAlign", TextAlign.ToString());
             // cueBanner
             InputUtil.Write(writer, "cueBanner", CueBanner, string.Empty);
             writer.WriteEndElement();
@@ -452,7 +452,7 @@ namespace C1.Win.C1InputPanel
         [
         C1Category("Appearance"),
         C1Description("InputDatePicker.TextAlign", "Gets or sets how text is aligned in the InputDatePicker."),
-        DefaultValue(HorizontalAlignment.Left),
+        DefaultValue(System.Windows.Forms.HorizontalAlignment.Left),
         Localizable(true)
         ]
         public HorizontalAlignment TextAlign

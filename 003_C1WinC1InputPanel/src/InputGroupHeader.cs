@@ -96,7 +96,7 @@ namespace C1.Win.C1InputPanel
             if (s.Length > 0)
                 TextAlign = (HorizontalAlignment)Enum.Parse(typeof(HorizontalAlignment), s);
             else
-                TextAlign = HorizontalAlignment.Left;
+                TextAlign = System.Windows.Forms.HorizontalAlignment.Left;
 
             // Size is converted with the invariant culture on both load and save, so "-1, -1"
             // round-trips the same way under any regional settings. The default "-1, -1" equals
@@ -146,7 +146,7 @@ namespace C1.Win.C1InputPanel
             if (HotkeyPrefix != HotkeyPrefix.Show)
                 writer.WriteAttributeString("hotkeyPrefix", HotkeyPrefix.ToString());
 
-            if (TextAlign != HorizontalAlignment.Left)
+            if (TextAlign != System.Windows.Forms.HorizontalAlignment.Left)
                 writer.WriteAttributeString("textAlign", TextAlign.ToString());
 
             // The comparison against "-1, -1" depends on the converter's exact output format,
@@ -204,7 +204,7 @@ namespace C1.Win.C1InputPanel
         /// Gets or sets how text is aligned in the <see cref="InputGroupHeader"/>.
         /// </summary>
         [C1Description("InputGroupHeader.TextAlign", "Gets or sets how text is aligned in the InputGroupHeader.")]
-        [DefaultValue(HorizontalAlignment.Left)]
+        [DefaultValue(System.Windows.Forms.HorizontalAlignment.Left)]
         [C1Category("Appearance")]        
         [Localizable(true)]
         public HorizontalAlignment TextAlign

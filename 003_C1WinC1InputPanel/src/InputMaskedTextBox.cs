@@ -109,7 +109,7 @@ namespace C1.Win.C1InputPanel
             }
             else
             {
-                TextAlign = HorizontalAlignment.Left;
+                TextAlign = System.Windows.Forms.HorizontalAlignment.Left;
             }
         }
 
@@ -151,7 +151,7 @@ namespace C1.Win.C1InputPanel
                 writer.WriteAttributeString("textMaskFormat", this.TextMaskFormat.ToString());
             }
             InputUtil.Write(writer, "readOnly", ReadOnly, false);
-            if (this.TextAlign != HorizontalAlignment.Left)
+            if (this.TextAlign != System.Windows.Forms.HorizontalAlignment.Left)
             {
                 writer.WriteAttributeString("textAlign", this.TextAlign.ToString());
             }
@@ -411,7 +411,7 @@ namespace C1.Win.C1InputPanel
         /// <summary>
         /// Gets or sets how text is aligned in the InputMaskedTextBox.
         /// </summary>
-        [DefaultValue(HorizontalAlignment.Left)]
+        [DefaultValue(System.Windows.Forms.HorizontalAlignment.Left)]
         [Localizable(true)]
         [C1Description("InputMaskedTextBox.TextAlign", "Gets or sets how text is aligned in the InputMaskedTextBox.")]
         [C1Category("Appearance")]

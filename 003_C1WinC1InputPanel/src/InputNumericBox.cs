@@ -102,7 +102,7 @@ namespace C1.Win.C1InputPanel
             }
             else
             {
-                this.TextAlign = HorizontalAlignment.Left;
+                this.TextAlign = System.Windows.Forms.HorizontalAlignment.Left;
             }
 
             this.CueBanner = InputUtil.Read(node, "cueBanner", "");
@@ -180,7 +180,7 @@ namespace C1.Win.C1InputPanel
             InputUtil.Write(writer, "readOnly", this.ReadOnly, false);
 
             // Left is the default, matching the fallback in Load.
-            if (TextAlign != HorizontalAlignment.Left)
+            if (TextAlign != System.Windows.Forms.HorizontalAlignment.Left)
             {
                 writer.WriteAttributeString("textAlign", this.TextAlign.ToString());
             }
@@ -877,7 +877,7 @@ namespace C1.Win.C1InputPanel
         /// </summary>
 		[C1Description("InputNumericBox.TextAlign", "Gets or sets how text is aligned in the InputNumericBox.")]
 		[C1Category("Appearance")]
-        [DefaultValue(HorizontalAlignment.Left)]
+        [DefaultValue(System.Windows.Forms.HorizontalAlignment.Left)]
         [Localizable(true)]
         public HorizontalAlignment TextAlign
         {

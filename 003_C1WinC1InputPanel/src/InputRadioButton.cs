@@ -52,7 +52,7 @@ namespace C1.Win.C1InputPanel
 			}
 			else
 			{
-				this.CheckAlign = HorizontalAlignment.Left;
+				this.CheckAlign = System.Windows.Forms.HorizontalAlignment.Left;
 			}
 		}
 
@@ -65,7 +65,7 @@ namespace C1.Win.C1InputPanel
 			InputUtil.Write(writer, "checked", this.Checked, false);
 			InputUtil.Write(writer, "groupName", this.GroupName, string.Empty);
 			InputUtil.Write(writer, "autoEllipsis", this.AutoEllipsis, true);
-			if (this.CheckAlign != HorizontalAlignment.Left)
+			if (this.CheckAlign != System.Windows.Forms.HorizontalAlignment.Left)
 			{
 				writer.WriteAttributeString("checkAlign", this.CheckAlign.ToString());
 			}
@@ -120,7 +120,7 @@ namespace C1.Win.C1InputPanel
 		/// Gets or sets the horizontal placement of the radio checkbox.
 		/// </summary>
 		[
-		DefaultValue(HorizontalAlignment.Left),
+		DefaultValue(System.Windows.Forms.HorizontalAlignment.Left),
 		Localizable(true),
 		C1Description("InputRadioButton.CheckAlign", "Specifies where the radio checkbox should be placed within the component."),
 		C1Category("Appearance")

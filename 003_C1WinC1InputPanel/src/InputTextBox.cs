@@ -56,7 +56,7 @@ namespace C1.Win.C1InputPanel
 			if (str.Length > 0)
 				TextAlign = (HorizontalAlignment)Enum.Parse(typeof(HorizontalAlignment), str);
 			else
-				TextAlign = HorizontalAlignment.Left;
+				TextAlign = System.Windows.Forms.HorizontalAlignment.Left;
 
 			CueBanner = InputUtil.Read(node, "cueBanner", string.Empty);
         }
@@ -78,7 +78,7 @@ namespace C1.Win.C1InputPanel
 			InputUtil.Write(writer, "readOnly", ReadOnly, false);
 			// Left is left out of the XML because Load falls back to Left when the attribute is
 			// missing.
-			if (TextAlign != HorizontalAlignment.Left)
+			if (TextAlign != System.Windows.Forms.HorizontalAlignment.Left)
 				writer.WriteAttributeString("textAlign", TextAlign.ToString());
 			InputUtil.Write(writer, "cueBanner", CueBanner, string.Empty);
 			writer.WriteEndElement();
@@ -182,7 +182,7 @@ namespace C1.Win.C1InputPanel
 		[Localizable(true)]
 		[C1Category("Appearance")]
 		[C1Description("InputTextBox.TextAlign", "Gets or sets how text is aligned in the InputTextBox.")]
-		[DefaultValue(HorizontalAlignment.Left)]
+		[DefaultValue(System.Windows.Forms.HorizontalAlignment.Left)]
 		public HorizontalAlignment TextAlign
 		{
 			get

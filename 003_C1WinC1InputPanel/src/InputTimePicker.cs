@@ -52,7 +52,7 @@ namespace C1.Win.C1InputPanel
 			if (str.Length > 0)
 				TextAlign = (HorizontalAlignment)Enum.Parse(typeof(HorizontalAlignment), str);
 			else
-				TextAlign = HorizontalAlignment.Left;
+				TextAlign = System.Windows.Forms.HorizontalAlignment.Left;
 
 			CueBanner = InputUtil.Read(node, "cueBanner", string.Empty);
 		}
@@ -70,7 +70,7 @@ namespace C1.Win.C1InputPanel
 			InputUtil.Write(writer, "spinButtonPressDelay", SpinButtonPressDelay, 500);
 			InputUtil.Write(writer, "spinButtonPressInterval", SpinButtonPressInterval, 150);
 			InputUtil.Write(writer, "readOnly", ReadOnly, false);
-			if (TextAlign != HorizontalAlignment.Left)
+			if (TextAlign != System.Windows.Forms.HorizontalAlignment.Left)
 				writer.WriteAttributeString("textAlign", TextAlign.ToString());
 			InputUtil.Write(writer, "cueBanner", CueBanner, string.Empty);
 
@@ -393,7 +393,7 @@ namespace C1.Win.C1InputPanel
 		[Localizable(true)]
 		[C1Category("Appearance")]
 		[C1Description("InputTimePicker.TextAlign", "Gets or sets how text is aligned in the InputTimePicker.")]
-		[DefaultValue(HorizontalAlignment.Left)]
+		[DefaultValue(System.Windows.Forms.HorizontalAlignment.Left)]
 		public HorizontalAlignment TextAlign
 		{
 			get

@@ -482,7 +482,6 @@ namespace C1.Win.C1InputPanel
 			UpdateHW();
 			
 			this.InnerImage = this.GetInnerImage(this.Image, this.ImageIndex, this.ImageKey);
-			InputTheme.Theme ti = tss.InputPanel;
 			CustomStyle cs = this.InputComponent.Style;
 
 			this.Style = cs.CustomizeStyle(tss[CoreStyles.OuterElement]);

@@ -7,7 +7,6 @@ using System.Collections.Specialized;
 
 namespace C1.Win.C1InputPanel
 {
-	using XStyleSet = InputTheme.SetPartStyles;
 
     //------------------------------------------------------------------------------
 	// XInputElement

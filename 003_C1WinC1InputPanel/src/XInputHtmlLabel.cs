@@ -5,6 +5,7 @@ using C1.Framework.Html;
 
 namespace C1.Win.C1InputPanel
 {
+	using HtmlElement = C1.Framework.Html.HtmlElement;
 	#region XInputHtmlLabel
 
 	/// <summary>

@@ -138,7 +138,6 @@ namespace C1.Win.C1InputPanel
 		{
 			UpdateHW(); // Measure
 
-			XInputStyle isty = xss.InputStyle;
 			CustomStyle cs = this.InputComponent.Style;
 
 			// Custom Feel
