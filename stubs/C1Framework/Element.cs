@@ -589,7 +589,7 @@ namespace C1.Framework
         }
 
         /// <summary>The origin of the element's children in the coordinates of the view.</summary>
-        internal virtual Point GetClientOrigin()
+        internal Point GetClientOrigin()
         {
             Point p = _location;
             for (Element e = _parent; e != null; e = e._parent)
@@ -936,8 +936,6 @@ namespace C1.Framework
             if (!Visible || !Bounds.Contains(pt))
                 return null;
             Point local = new Point(pt.X - _location.X, pt.Y - _location.Y);
-            Point offset = GetChildOffset();
-            local.Offset(-offset.X, -offset.Y);
             for (int i = Children.Count - 1; i >= 0; i--)
             {
                 Element hit = Children[i].HitTest(local);
@@ -945,12 +943,6 @@ namespace C1.Framework
                     return hit;
             }
             return HitTestable ? this : null;
-        }
-
-        /// <summary>An extra offset of the children (scrolling); zero in the base.</summary>
-        internal virtual Point GetChildOffset()
-        {
-            return Point.Empty;
         }
 
         public virtual bool IsInputKey(Keys keyData)
