@@ -1101,7 +1101,7 @@ namespace C1.Framework
                 vp.X += vw;
             _scrollable.Location = vp.Location;
             _scrollable.SetLayoutSize(vp.Size);
-            _scrollable.SetDirty(false);
+            _scrollable.SetDirty(false, false);
 
             _vbar.LargeChange = vp.Height;
             _vbar.Maximum = Math.Max(0, ext.Height - vp.Height);
