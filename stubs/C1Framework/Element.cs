@@ -19,6 +19,21 @@ namespace C1.Framework
             _owner = owner;
         }
 
+        public new Element this[int index]
+        {
+            get { return base[index]; }
+            set
+            {
+                Element old = base[index];
+                if (old == value)
+                    return;
+                Attach(value);
+                base[index] = value;
+                Detach(old);
+                Changed();
+            }
+        }
+
         public new void Add(Element e)
         {
             Attach(e);
