@@ -44,6 +44,13 @@ namespace C1.Framework
             get { return _control; }
         }
 
+        /// <summary>A state change (enabled, hot, ...) is pushed to the control.</summary>
+        protected override void OnStateChanged(ElementFlags oldFlags)
+        {
+            base.OnStateChanged(oldFlags);
+            ApplyStyle();
+        }
+
         /// <summary>A container control the hosted control is put in; none in the base.</summary>
         protected virtual Control HostPanel
         {
