@@ -242,6 +242,15 @@ namespace C1.Win.C1InputPanel
 			}
 			_format = template;
 
+			// Rounding takes at most 28 decimals, and the padding never goes past the digits the
+			// box accepts.
+			if (_maxDecDigitCount > MaxDecimals)
+				_maxDecDigitCount = MaxDecimals;
+			if (_minDecDigitCount > _maxDecDigitCount)
+				_minDecDigitCount = _maxDecDigitCount;
+			if (_minIntDigitCount > _maxIntDigitCount)
+				_minIntDigitCount = _maxIntDigitCount;
+
 			// The sign counts as prefix or suffix only when nothing but literals lies between it
 			// and the end of the text.
 			int first = -1;
@@ -326,9 +335,6 @@ namespace C1.Win.C1InputPanel
 					_keepScale = true;
 					break;
 			}
-			if (_minIntDigitCount > _maxIntDigitCount)
-				_minIntDigitCount = _maxIntDigitCount;
-
 			StringBuilder sb = new StringBuilder();
 			foreach (char c in _negativePart ? negativePattern : pattern)
 			{
@@ -513,8 +519,6 @@ namespace C1.Win.C1InputPanel
 			{
 				// The mantissa has as many integer digits as the format has placeholders.
 				_maxIntDigitCount = Math.Max(1, Math.Min(intPlaceholders, MaxDecimals));
-				if (_minIntDigitCount > _maxIntDigitCount)
-					_minIntDigitCount = _maxIntDigitCount;
 			}
 			return sb.ToString();
 		}
