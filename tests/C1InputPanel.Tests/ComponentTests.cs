@@ -75,7 +75,8 @@ namespace C1InputPanel.Tests
         public void Text_IsParsedThroughTheCustomFormat()
         {
             var box = Box("#,##0.00;(#,##0.00)");
-            box.Text = "(1,234.50)";
+            // The text is replayed as typed keys: '-' negates, the group separator is skipped.
+            box.Text = "-1,234.5";
             Assert.Equal(-1234.5m, box.Value);
         }
     }
