@@ -221,9 +221,7 @@ namespace C1.Win.C1InputPanel
 					if (e != null && e.FocusIfAvailable(false))
 						return true;
 				}
-				// The previous sibling is tried only when index > 1, so the first sibling (index
-				// 0) is never tried.
-				if (index > 1)
+				if (index > 0)
 				{
 					e = children[index - 1] as XInputElement;
 					if (e != null && e.FocusIfAvailable(false))
