@@ -707,4 +707,66 @@ Public Module UserCode
 #End Region
 
 
+#Region "//<<NAME_Start>>FindMemoParentNode: 递归查找备忘录父节点"
+    ' Args(0): System.Int32 
+    '返回值必须是Object类型
+    Function FindMemoParentNode(ByVal Args As Object()) As Object
+        '从给定节点开始逐级向上查找父节点,节点编号依次插到CurrentMemoNodeIDSet的最前面
+        Dim lNodeID As Integer = Args(0)
+        Dim rowInfo As DataRow = DataTables("备忘录").Find("节点编号 = " & lNodeID)
+        ' The search stops at an ID without a row: the root's parent. The set then holds the path from the root
+        ' down to the node; 展开备忘录节点 follows it and empties it.
+        If rowInfo Is Nothing Then Return False
+        CurrentMemoNodeIDSet.Insert(0, lNodeID)
+        If rowInfo.IsNull("父节点编号") = False Then
+            Functions.Execute("递归查找备忘录父节点", rowInfo.Item("父节点编号"))
+        End If
+        Return True
+
+    End Function
+#End Region
+
+
+#Region "//<<NAME_Start>>ExpandMemoNode: 展开备忘录节点"
+    '返回值必须是Object类型
+    Function ExpandMemoNode(ByVal Args As Object()) As Object
+        '按CurrentMemoNodeIDSet中的路径,从根节点开始逐级展开备忘录树,选中路径上的最后一个节点
+        Dim objTreeNode As TreeNode = Nothing
+        Dim bResult As Boolean = False
+
+        If Forms("系统导航窗口").Opened Then
+            Dim objTreeView As TreeView = Forms("系统导航窗口").Controls("备忘录树")
+            Dim objNodes As TreeNodes = objTreeView.Nodes
+            For Each lNodeID As Integer In CurrentMemoNodeIDSet
+                Dim objFound As TreeNode = Nothing
+                For Each objNode As TreeNode In objNodes
+                    If objNode.Name = CStr(lNodeID) Then
+                        objFound = objNode
+                        Exit For
+                    End If
+                Next
+                If objFound Is Nothing Then Exit For
+                objTreeNode = objFound
+                ' Expanding a folder loads its children (BeforeExpand of 备忘录树) before the next level is searched.
+                objTreeNode.Expand()
+                objNodes = objTreeNode.Nodes
+            Next
+
+            If Not objTreeNode Is Nothing Then
+                objTreeView.SelectedNode = objTreeNode
+                CurrentMemoNode = objTreeNode
+                CurrentMemoNodeID = objTreeNode.Name
+                CurrentMemoNodeType = DataTables("备忘录").Find("节点编号 = " & objTreeNode.Name).Item("节点类型")
+                bResult = True
+            End If
+        End If
+
+        '路径用完后清空,下一次查找重新开始
+        CurrentMemoNodeIDSet.Clear()
+        Return bResult
+
+    End Function
+#End Region
+
+
 End Module

@@ -541,14 +541,21 @@ Namespace Foxtable
             End Using
         End Function
 
-        ''' <summary>Stores a file's bytes into a binary column of this row in the data source.</summary>
+        ''' <summary>Stores a file's bytes into a binary column of this row in the data source (and in the loaded row,
+        ''' so a later Save writes them back unchanged).</summary>
         Public Sub SQLInsertFile(col As String, file As String)
+            Dim bytes = System.IO.File.ReadAllBytes(file)
             Using cn = Host.Connections.Open(DataTable.ConnectionName),
                   cmd As New SqliteCommand("UPDATE [" & DataTable.Name & "] SET [" & col & "] = @v WHERE [_Identify] = @id", cn)
-                cmd.Parameters.AddWithValue("@v", System.IO.File.ReadAllBytes(file))
+                cmd.Parameters.AddWithValue("@v", bytes)
                 cmd.Parameters.AddWithValue("@id", Base("_Identify"))
                 cmd.ExecuteNonQuery()
             End Using
+            Dim unchanged = Base.RowState = System.Data.DataRowState.Unchanged
+            DataTable.Loading = True
+            Base(col) = bytes
+            If unchanged Then Base.AcceptChanges()
+            DataTable.Loading = False
         End Sub
     End Class
 

@@ -467,6 +467,13 @@ Namespace Foxtable
         End Property
 
         Public Property ImageMap As ImageMap
+            Get
+                Return _table.ImageMap(Name)
+            End Get
+            Set(value As ImageMap)
+                _table.SetImageMap(Name, value)
+            End Set
+        End Property
 
         Public Function IsNumeric() As Boolean
             Dim t = Column.DataType
