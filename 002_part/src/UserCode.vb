@@ -707,4 +707,70 @@ Public Module UserCode
 #End Region
 
 
+#Region "//<<NAME_Start>>递归查找父节点: 递归查找父节点"
+    ' Args(0): System.Int32 
+    '返回值必须是Object类型
+    Function 递归查找父节点(ByVal Args As Object()) As Object
+        '取得节点及其所有上级节点的编号,从根节点开始依次放入 CurrentAddrNodeIDSet
+        Dim lNodeID As Integer = Args(0)
+        Dim rowNode As DataRow
+
+        '只有一个参数时为首次调用,清空上次的结果;递归调用时带第二个参数
+        If Args.Length < 2 Then
+            CurrentAddrNodeIDSet.Clear()
+        End If
+        rowNode = DataTables("通讯录").Find("[节点编号] = " & lNodeID)
+        If rowNode Is Nothing Then Return False
+
+        '先查找父节点,根节点的父节点编号为0
+        If rowNode.Item("父节点编号") > 0 Then
+            Functions.Execute("递归查找父节点", rowNode.Item("父节点编号"), True)
+        End If
+        CurrentAddrNodeIDSet.Add(lNodeID)
+        CurrentAddrNodeID = lNodeID
+        CurrentAddrNodeType = rowNode.Item("节点类型")
+        Return True
+
+    End Function
+#End Region
+
+
+#Region "//<<NAME_Start>>展开通讯录节点: 展开通讯录节点"
+    '返回值必须是Object类型
+    Function 展开通讯录节点(ByVal Args As Object()) As Object
+        '按 CurrentAddrNodeIDSet 中的节点编号,从根节点开始逐层展开通讯录树,并选中最后一个节点
+        Dim objTreeView As TreeView = Forms("系统导航窗口").Controls("通讯录树")
+        Dim objTreeNode As TreeNode = Nothing
+        Dim objNodeLoop As TreeNode
+        Dim m As Integer
+
+        For m = 0 To CurrentAddrNodeIDSet.Count - 1
+            objTreeNode = Nothing
+            For Each objNodeLoop In objTreeView.AllNodes
+                If objNodeLoop.Name = CStr(CurrentAddrNodeIDSet(m)) Then
+                    objTreeNode = objNodeLoop
+                    Exit For
+                End If
+            Next
+            '树中没有该节点(上级节点的子节点尚未建立)
+            If objTreeNode Is Nothing Then Return False
+
+            '上级节点:子节点尚未建立时先建立,再展开
+            If m < CurrentAddrNodeIDSet.Count - 1 Then
+                If objTreeNode.Nodes.Count = 0 Then
+                    Functions.Execute("建立子类节点函数", CurrentAddrNodeIDSet(m), objTreeNode)
+                End If
+                objTreeNode.Expand()
+            End If
+        Next
+        If objTreeNode Is Nothing Then Return False
+
+        objTreeView.SelectedNode = objTreeNode
+        CurrentAddrNode = objTreeNode
+        Return True
+
+    End Function
+#End Region
+
+
 End Module

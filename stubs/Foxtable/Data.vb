@@ -197,7 +197,7 @@ Namespace Foxtable
         End Function
 
         Private Function Quoted() As String
-            Return "[" & Name & "]"
+            Return "[" & If(SourceName, Name) & "]"
         End Function
 
         Public Sub Load()
@@ -572,7 +572,7 @@ Namespace Foxtable
         End Property
 
         Public Function GetEnumerator() As IEnumerator(Of DataCol) Implements IEnumerable(Of DataCol).GetEnumerator
-            Return _table.Base.Columns.Cast(Of DataColumn).Select(Function(c) New DataCol(c)).ToList().GetEnumerator()
+            Return _table.Base.Columns.Cast(Of DataColumn).Where(Function(c) Not c.ColumnName.StartsWith("_")).Select(Function(c) New DataCol(c)).ToList().GetEnumerator()
         End Function
 
         Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator

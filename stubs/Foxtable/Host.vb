@@ -140,10 +140,11 @@ Namespace Foxtable
             If MainForm IsNot Nothing Then MainForm.RemoveTable(t)
         End Sub
 
-        ''' <summary>The table whose grid has the focus, else the main window's.</summary>
+        ''' <summary>The table whose grid has the focus, else the one whose grid had it last, else the main window's.</summary>
         Friend Shared ReadOnly Property CurrentTable As Table
             Get
                 Dim focused = Tables.FirstOrDefault(Function(t) t.Grid.ContainsFocus)
+                If focused Is Nothing AndAlso LastTable IsNot Nothing AndAlso Tables.Contains(LastTable.Name) AndAlso Not LastTable.Grid.IsDisposed Then focused = LastTable
                 Return If(focused, MainForm.ShownTable)
             End Get
         End Property

@@ -86,6 +86,7 @@ Namespace Foxtable
                     b.SetBounds(CInt(If(x.@x, "0")), CInt(If(x.@y, "0")), CInt(If(x.@w, "100")), CInt(If(x.@h, "24")))
                 End If
                 If x.@visible = "False" Then b.Visible = False
+                If x.@enabled = "False" Then b.Enabled = False
                 If TypeOf c Is WinForm.TabControl Then
                     For Each p In x.Elements("TabPage")
                         Dim page = DirectCast(c, WinForm.TabControl).TabPages.Add(p.@name, p.@text)
@@ -126,6 +127,7 @@ Namespace Foxtable
                 Case "ListView" : Return New WinForm.ListView(form, n, New SWF.ListView() With {.View = View.Details})
                 Case "Chart" : Return New WinForm.Chart(form, n, New SWF.Panel() With {.BorderStyle = BorderStyle.FixedSingle})
                 Case "Table", "RecordGrid"
+                    If x.@main = "True" OrElse x.@copy = "True" Then Return FormTable(form, x)
                     Dim source = x.@table
                     If source IsNot Nothing AndAlso Not Host.DataTables.Contains(source) Then Host.DataTables.Load(source)
                     Dim dt = If(source Is Nothing, New DataTable(New System.Data.DataTable(form.Name & "_" & n)), Host.DataTables(source))

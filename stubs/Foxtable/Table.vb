@@ -93,6 +93,7 @@ Namespace Foxtable
                     _grid = New C1.Win.C1FlexGrid.C1FlexGrid With {.AutoGenerateColumns = True, .AllowUserToAddRows = False,
                         .AllowUserToDeleteRows = False, .ReadOnly = Not _allowEdit, .Dock = DockStyle.Fill, .DataSource = Source}
                     AddHandler _grid.DataBindingComplete, Sub() RefreshHeader()
+                    AddHandler _grid.Enter, Sub() Host.LastTable = Me
                     AddHandler _grid.CellBeginEdit, Sub(s, a)
                                                         Dim e As New RowColEventArgs(Me)
                                                         Host.RaiseTableEvent(_dataTable.Name, "PrepareEdit", e)
@@ -404,7 +405,7 @@ Namespace Foxtable
             End Get
         End Property
         Public Function GetEnumerator() As IEnumerator(Of Col) Implements IEnumerable(Of Col).GetEnumerator
-            Return _table.VisibleColumns.Select(Function(n) New Col(_table, n)).ToList().GetEnumerator()
+            Return _table.DataTable.Base.Columns.Cast(Of DataColumn).Where(Function(c) Not c.ColumnName.StartsWith("_")).Select(Function(c) New Col(_table, c.ColumnName)).ToList().GetEnumerator()
         End Function
         Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
             Return GetEnumerator()

@@ -666,10 +666,13 @@ Namespace Foxtable.WinForm
                 Return DirectCast(BaseControl, SWF.TreeView)
             End Get
         End Property
-        Public ReadOnly Property SelectedNode As TreeNode
+        Public Property SelectedNode As TreeNode
             Get
                 Return TreeNode.Of(Tree.SelectedNode)
             End Get
+            Set(value As TreeNode)
+                Tree.SelectedNode = If(value Is Nothing, Nothing, value.Base)
+            End Set
         End Property
         Public ReadOnly Property Nodes As TreeNodes
             Get

@@ -17,7 +17,7 @@ Public Class StartTests
     <Fact>
     Sub CancelledTablesLoadOnDemand()
         Assert.False(DataTables.Contains("民族表"))
-        Assert.False(DataTables.Contains("公司信息"))
+        Assert.False(DataTables.Contains("缺省表列宽设置"))
         Assert.True(DataTables.Contains("通讯录"))
         DataTables.Load("民族表")
         Assert.True(DataTables("民族表").DataRows.Count > 0)
