@@ -711,6 +711,7 @@ Namespace Foxtable.WinForm
         End Function
         Public Function Add(name As String, text As String, imageKey As String) As TreeNode
             Dim n = _nodes.Add(CStr(name), CStr(text), CStr(imageKey), CStr(imageKey))
+            UseImage(n, CStr(imageKey))
             Return TreeNode.Of(n)
         End Function
         Public Function GetEnumerator() As IEnumerator(Of TreeNode) Implements IEnumerable(Of TreeNode).GetEnumerator

@@ -137,6 +137,9 @@ Public Class ContactTests
         Assert.Equal("江南贸易有限公司", row("单位名"))
         Assert.Equal("0512-87654321", row("公司电话"))
         Assert.Equal("苏州市", row("公司地址市"))
+        Functions.Execute("计算全部字段内容", row.DataRow)
+        Assert.Contains(" 江南贸易有限公司", row("全部字段内容"))
+        Assert.Contains(" 0512-87654321", row("全部字段内容"))
         row.Delete()
         DataTables("通讯录").Save()
     End Sub
