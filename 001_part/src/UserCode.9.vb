@@ -6,21 +6,6 @@ Imports Foxtable.RibbonMenu
 
 Partial Public Module UserCode
 
-    Public Sub MemoTree_AfterLoad(ByVal e As Foxtable.FormEventArgs)
-        '备忘录树:添加根节点(节点编号0),展开时由备忘录树的BeforeExpand事件加载第一级节点
-        Dim mTree As TreeView = e.Form.Controls("备忘录树")
-        Dim mRow As DataRow = DataTables("备忘录").Find("节点编号 = 0")
-        Dim RootNode As TreeNode
-
-        If mRow Is Nothing Then Exit Sub
-
-        mTree.Nodes.Clear()
-        RootNode = mTree.Nodes.Add("0", mRow("节点名称"), "MemoFolderClose_16.ico")
-        ' The blank child gives the root an expander, as the loader does for folders.
-        RootNode.Nodes.Add("")
-        RootNode.Expand()
-    End Sub
-
     Public Sub MemoManage_AfterLoad(ByVal e As Foxtable.FormEventArgs)
         '建立两个备忘录编辑框,并挂上全局模块中的编辑框事件
         Dim MemoText As New System.Windows.Forms.RichTextBox()
