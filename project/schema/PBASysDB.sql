@@ -18,7 +18,6 @@ CREATE TABLE [收入支出类型] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT
 CREATE TABLE [往来关系] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [_SortKey] REAL, [关系名] TEXT, [关系] TEXT, [手机] TEXT, [电话] TEXT, [传真] TEXT, [邮件] TEXT, [地址] TEXT, [创建时间] DATETIME, [更新时间] DATETIME);
 INSERT INTO [通讯录] ([_SortKey], [节点编号], [父节点编号], [节点名称], [节点类型], [节点索引]) VALUES (1, 1, 0, '通讯录', '0', 0);
 INSERT INTO [备忘录] ([_SortKey], [节点编号], [父节点编号], [节点名称], [节点类型], [节点索引]) VALUES (0, 0, -1, '我的备忘录', '0', 0), (1, 1, 0, '所有备忘录', '0', 0);
-CREATE VIEW [备忘录搜索_搜索结果表] AS SELECT * FROM [备忘录];
 INSERT INTO [表列宽设置] ([_SortKey], [表名称], [列名], [列标题], [显隐], [宽度]) VALUES
   (1, '通讯录', '节点名称', '姓名', 1, 100), (2, '通讯录', '手机', '手机', 1, 100), (3, '通讯录', '单位名', '单位', 1, 160), (4, '通讯录', '备注', '备注', 1, 200),
   (5, '家庭成员', '家庭成员', '家庭成员', 1, 100), (6, '家庭成员', '性别', '性别', 1, 60), (7, '家庭成员', '生日', '生日', 1, 100), (8, '家庭成员', '备注', '备注', 1, 200),

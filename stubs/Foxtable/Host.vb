@@ -133,7 +133,7 @@ Namespace Foxtable
         End Sub
 
         Friend Shared Sub OnTableAdded(t As Table)
-            If MainForm IsNot Nothing AndAlso t.Name = t.DataTable.Name AndAlso Not t.DataTable.IsFormTable Then MainForm.AddTable(t)
+            If MainForm IsNot Nothing AndAlso t.Name = t.DataTable.Name Then MainForm.AddTable(t)
         End Sub
 
         Friend Shared Sub OnTableRemoved(t As Table)

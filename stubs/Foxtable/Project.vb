@@ -131,7 +131,6 @@ Namespace Foxtable
                     Dim source = x.@table
                     If source IsNot Nothing AndAlso Not Host.DataTables.Contains(source) Then Host.DataTables.Load(source)
                     Dim dt = If(source Is Nothing, New DataTable(New System.Data.DataTable(form.Name & "_" & n)), Host.DataTables(source))
-                    If x.@connection IsNot Nothing Then dt = Host.DataTables.AddFormTable(form.Name & "_" & n, x.@connection)
                     Dim t As New Table(form.Name & "_" & n, dt)
                     If x.@filter IsNot Nothing Then t.Filter = x.@filter
                     Host.Tables.Add(t)
