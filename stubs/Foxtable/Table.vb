@@ -310,10 +310,6 @@ Namespace Foxtable
         Public Sub SavePDF(fileName As String)
             Throw New NotSupportedException("SavePDF")
         End Sub
-
-        Public Sub SaveExcel(fileName As String, sheetName As String, flags As SaveExcelFlags)
-            Throw New NotSupportedException("SaveExcel")
-        End Sub
     End Class
 
     Partial Public Class Rows
