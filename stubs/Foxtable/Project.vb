@@ -128,6 +128,7 @@ Namespace Foxtable
                 Case "Table", "RecordGrid"
                     Dim source = x.@table
                     If source IsNot Nothing AndAlso Not Host.DataTables.Contains(source) Then Host.DataTables.Load(source)
+                    If x.@main = "True" Then Return New WinForm.TableControl(form, n, Host.Tables(source), Host.Tables(source).SharedGrid())
                     Dim dt = If(source Is Nothing, New DataTable(New System.Data.DataTable(form.Name & "_" & n)), Host.DataTables(source))
                     Dim t As New Table(form.Name & "_" & n, dt)
                     If x.@filter IsNot Nothing Then t.Filter = x.@filter
