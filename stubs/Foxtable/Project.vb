@@ -130,7 +130,6 @@ Namespace Foxtable
                     If x.@main = "True" OrElse x.@copy = "True" Then Return FormTable(form, x)
                     Dim source = x.@table
                     If source IsNot Nothing AndAlso Not Host.DataTables.Contains(source) Then Host.DataTables.Load(source)
-                    If x.@main = "True" Then Return New WinForm.TableControl(form, n, Host.Tables(source), Host.Tables(source).SharedGrid())
                     Dim dt = If(source Is Nothing, New DataTable(New System.Data.DataTable(form.Name & "_" & n)), Host.DataTables(source))
                     Dim t As New Table(form.Name & "_" & n, dt)
                     If x.@filter IsNot Nothing Then t.Filter = x.@filter
