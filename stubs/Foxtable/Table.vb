@@ -303,14 +303,6 @@ Namespace Foxtable
             End Set
         End Property
 
-        Public Sub Subtotal(clearFirst As Boolean)
-            Throw New NotSupportedException("Subtotal")
-        End Sub
-
-        Public Sub SavePDF(fileName As String)
-            Throw New NotSupportedException("SavePDF")
-        End Sub
-
         Public Sub SaveExcel(fileName As String, sheetName As String, flags As SaveExcelFlags)
             Throw New NotSupportedException("SaveExcel")
         End Sub

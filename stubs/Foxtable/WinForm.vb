@@ -308,9 +308,13 @@ Namespace Foxtable.WinForm
         Sub New(form As Form, name As String, base As SWF.Control)
             MyBase.New(form, name, base)
         End Sub
-        ''' <summary>Raises the button's Click handler at once, whether or not the button is shown.</summary>
+        ''' <summary>Clicks the button at once (its Click event, so the handler bound to it), whether or not it is shown.</summary>
         Public Sub PerformClick()
-            Host.RaiseControlEvent(Me, "Click", New ControlEventArgs(Form, Me))
+            Try
+                GetType(SWF.Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(BaseControl, New Object() {EventArgs.Empty})
+            Catch ex As Reflection.TargetInvocationException
+                Runtime.ExceptionServices.ExceptionDispatchInfo.Capture(ex.InnerException).Throw()
+            End Try
         End Sub
     End Class
 
@@ -574,9 +578,6 @@ Namespace Foxtable.WinForm
         Inherits Control
         Sub New(form As Form, name As String, base As SWF.Control)
             MyBase.New(form, name, base)
-        End Sub
-        Public Sub Print(showPreview As Boolean, showDialog As Boolean)
-            Throw New NotSupportedException("Chart.Print")
         End Sub
     End Class
 
