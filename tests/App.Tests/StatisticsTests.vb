@@ -108,4 +108,23 @@ Public Class StatisticsTests
         Assert.Equal({"Btn_数据设置", "Btn_数据筛选", "Btn_生成统计表", "Btn_数据统计", "Btn_生成饼图", "Btn_生成饼图1"}, clicked)
         f.Close()
     End Sub
+    <Fact>
+    Sub ChartPrintShowsAPreviewOfTheChart()
+        Dim f = Forms("收支统计分析")
+        f.Open()
+        Dim preview As SWF.Form = Nothing, page As Drawing.Image = Nothing
+        Dim timer As New SWF.Timer With {.Interval = 200}
+        AddHandler timer.Tick, Sub()
+                                   preview = SWF.Application.OpenForms.Cast(Of SWF.Form).FirstOrDefault(Function(x) x.Text = "打印预览 - ChartBaseCount")
+                                   If preview Is Nothing Then Return
+                                   timer.Stop()
+                                   page = AllControls(preview).OfType(Of SWF.PictureBox).Single().Image
+                                   preview.Close()
+                               End Sub
+        timer.Start()
+        f.Controls("Btn_基本账户打印").PerformClick()
+        f.Close()
+        Assert.NotNull(preview)
+        Assert.NotNull(page)
+    End Sub
 End Class
