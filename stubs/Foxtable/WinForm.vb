@@ -105,7 +105,7 @@ Namespace Foxtable.WinForm
                 f.Location = New System.Drawing.Point(x, y)
             End If
             _opened = True
-            f.Show()
+            If _def.@dock IsNot Nothing Then Host.MainForm.DockForm(f, _def.@dock) Else f.Show()
             Host.RaiseFormEvent(_def, "AfterLoad", New FormEventArgs(Me))
         End Sub
 

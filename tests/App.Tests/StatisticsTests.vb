@@ -127,4 +127,12 @@ Public Class StatisticsTests
         Assert.NotNull(preview)
         Assert.NotNull(page)
     End Sub
+    <Fact>
+    Sub DockedStatisticsWindowIsAtLeast260Wide()
+        Dim f = Forms("数据统计分析")
+        f.Open()
+        Assert.Equal(260, f.Panel.Parent.Parent.Parent.Width)
+        f.Close()
+        Assert.False(f.Opened)
+    End Sub
 End Class
