@@ -303,14 +303,6 @@ Namespace Foxtable
                 Grid.RowTemplate.Height = value
             End Set
         End Property
-
-        Public Sub Subtotal(clearFirst As Boolean)
-            Throw New NotSupportedException("Subtotal")
-        End Sub
-
-        Public Sub SavePDF(fileName As String)
-            Throw New NotSupportedException("SavePDF")
-        End Sub
     End Class
 
     Partial Public Class Rows
