@@ -115,7 +115,7 @@ Namespace Foxtable
                 Case "Label" : Return New WinForm.Label(form, n, New SWF.Label() With {.AutoSize = False})
                 Case "LinkLabel" : Return New WinForm.Label(form, n, New SWF.LinkLabel() With {.AutoSize = False})
                 Case "TextBox" : Return New WinForm.TextBox(form, n, New SWF.TextBox() With {.Multiline = x.@multiline = "True"})
-                Case "ComboBox" : Return New WinForm.ComboBox(form, n, New SWF.ComboBox())
+                Case "ComboBox" : Return New WinForm.ComboBox(form, n, New SWF.ComboBox()) With {.ComboList = x.@list}
                 Case "DateTimePicker" : Return New WinForm.DateTimePicker(form, n, New SWF.DateTimePicker())
                 Case "CheckBox" : Return New WinForm.CheckBox(form, n, New SWF.CheckBox())
                 Case "Panel" : Return New WinForm.Panel(form, n, New SWF.Panel())
@@ -126,6 +126,7 @@ Namespace Foxtable
                 Case "ListView" : Return New WinForm.ListView(form, n, New SWF.ListView() With {.View = View.Details})
                 Case "Chart" : Return New WinForm.Chart(form, n, New SWF.Panel() With {.BorderStyle = BorderStyle.FixedSingle})
                 Case "Table", "RecordGrid"
+                    If x.@view IsNot Nothing Then Return ViewControl(form, x)
                     Dim source = x.@table
                     If source IsNot Nothing AndAlso Not Host.DataTables.Contains(source) Then Host.DataTables.Load(source)
                     Dim dt = If(source Is Nothing, New DataTable(New System.Data.DataTable(form.Name & "_" & n)), Host.DataTables(source))
@@ -144,11 +145,14 @@ Namespace Foxtable
             If Not Host.Tables.Contains(c.Binding(0)) Then Return
             Dim t = Host.Tables(c.Binding(0))
             Dim refresh As EventHandler = Sub() c.RefreshFromRow()
+            Dim changed As System.ComponentModel.ListChangedEventHandler = Sub() c.RefreshFromRow()
             AddHandler t.Source.CurrentChanged, refresh
             AddHandler t.Source.CurrentItemChanged, refresh
+            AddHandler t.Source.ListChanged, changed
             AddHandler c.BaseControl.Disposed, Sub()
                                                    RemoveHandler t.Source.CurrentChanged, refresh
                                                    RemoveHandler t.Source.CurrentItemChanged, refresh
+                                                   RemoveHandler t.Source.ListChanged, changed
                                                End Sub
             c.RefreshFromRow()
         End Sub

@@ -93,6 +93,8 @@ Namespace Foxtable
                     _grid = New C1.Win.C1FlexGrid.C1FlexGrid With {.AutoGenerateColumns = True, .AllowUserToAddRows = False,
                         .AllowUserToDeleteRows = False, .ReadOnly = Not _allowEdit, .Dock = DockStyle.Fill, .DataSource = Source}
                     AddHandler _grid.DataBindingComplete, Sub() RefreshHeader()
+                    AddHandler _grid.CellFormatting, AddressOf FormatCell
+                    AddHandler _grid.Paint, Sub() ApplyAreaStyles()
                     AddHandler _grid.CellBeginEdit, Sub(s, a)
                                                         Dim e As New RowColEventArgs(Me)
                                                         Host.RaiseTableEvent(_dataTable.Name, "PrepareEdit", e)

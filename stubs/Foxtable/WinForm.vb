@@ -123,6 +123,7 @@ Namespace Foxtable.WinForm
 
         Public Sub SetTheme(themeName As String)
             BaseForm.Tag = themeName
+            BaseForm.BackColor = ThemeColor(themeName)
         End Sub
 
         Public Sub StopRedraw()
@@ -260,7 +261,12 @@ Namespace Foxtable.WinForm
             If t Is Nothing OrElse Refreshing OrElse t.Current Is Nothing Then Return
             Dim v = ValueForColumn()
             If Equals(t.Current(Binding(1)), v) Then Return
-            t.Current(Binding(1)) = v
+            Refreshing = True
+            Try
+                t.Current(Binding(1)) = v
+            Finally
+                Refreshing = False
+            End Try
         End Sub
 
         Friend Overridable Function ValueForColumn() As Object
@@ -273,7 +279,7 @@ Namespace Foxtable.WinForm
 
         Friend Sub RefreshFromRow()
             Dim t = BoundTable
-            If t Is Nothing Then Return
+            If t Is Nothing OrElse Refreshing Then Return
             Refreshing = True
             Try
                 ShowValue(If(t.Current Is Nothing, Nothing, t.Current(Binding(1))))
@@ -564,7 +570,7 @@ Namespace Foxtable.WinForm
         Inherits Control
         Public ReadOnly Property Table As Table
         Sub New(form As Form, name As String, table As Table)
-            MyBase.New(form, name, table.Grid)
+            MyBase.New(form, name, New RecordView(table))
             Me.Table = table
         End Sub
     End Class
@@ -854,12 +860,15 @@ Namespace Foxtable.WinForm
                 List.GridLines = value
             End Set
         End Property
+        Friend CurrentSet As ListViewRow
+        ''' <summary>The selected row, else the row last made current by code.</summary>
         Public Property Current As ListViewRow
             Get
-                If List.SelectedItems.Count = 0 Then Return Nothing
+                If List.SelectedItems.Count = 0 Then Return CurrentSet
                 Return ListViewRow.Of(Me, List.SelectedItems(0))
             End Get
             Set(value As ListViewRow)
+                CurrentSet = value
                 List.SelectedItems.Clear()
                 If value IsNot Nothing Then value.Selected = True
             End Set
@@ -1054,6 +1063,7 @@ Namespace Foxtable.WinForm
             End Set
         End Property
         Public Sub Delete()
+            If _owner.CurrentSet Is Me Then _owner.CurrentSet = Nothing
             Base.Remove()
         End Sub
     End Class

@@ -1,0 +1,265 @@
+Imports System.Windows.Forms
+
+''' <summary>The record windows: currencies, accounts, income/expense types, ledger, relations, family members, companies.</summary>
+Public Class RecordWindowTests
+    Implements IDisposable
+
+    Public Sub New()
+        TestProject.Open()
+    End Sub
+
+    ''' <summary>Leaves the start-up state that other tests look at: no edit flag, 公司信息 not loaded.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Vars("g_EditFlag") = 0
+        If DataTables.Contains("公司信息") Then DataTables.Unload("公司信息")
+    End Sub
+
+    ''' <summary>Answers the next message boxes in turn as a user would, pressing the button of each answer
+    ''' (found by its result or, as Mono's message box sets none on some buttons, by its text).</summary>
+    Private Shared Sub Answer(ParamArray answers As DialogResult())
+        Dim t As New Threading.Thread(
+            Sub()
+                Dim done As New HashSet(Of System.Windows.Forms.Form)
+                For Each a In answers
+                    Dim box As System.Windows.Forms.Form = Nothing
+                    Dim until = Now.AddSeconds(20)
+                    While box Is Nothing AndAlso Now < until
+                        Threading.Thread.Sleep(50)
+                        box = Application.OpenForms.Cast(Of System.Windows.Forms.Form).FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm" AndAlso f.Visible AndAlso Not done.Contains(f))
+                    End While
+                    If box Is Nothing Then Return
+                    done.Add(box)
+                    Dim answer = a
+                    box.Invoke(Sub()
+                                   Dim b = box.Controls.OfType(Of System.Windows.Forms.Button).First(Function(x) x.DialogResult = answer OrElse x.Text.Replace("&", "") = answer.ToString())
+                                   b.PerformClick()
+                               End Sub)
+                Next
+            End Sub) With {.IsBackground = True}
+        t.Start()
+    End Sub
+
+    Private Shared Function Ctl(form As String, name As String) As Object
+        Return Forms(form).Controls(name)
+    End Function
+
+    Private Shared Function LedgerCount(filter As String) As Long
+        Dim cmd As New SQLCommand With {.ConnectionName = "精英商务助理数据库", .CommandText = "Select Count(*) From {流水账} Where " & filter}
+        Return CLng(cmd.ExecuteScalar())
+    End Function
+
+    <Fact>
+    Sub CurrencyAddWritesTheNewRowAndCancelRejectsIt()
+        Forms("系统导航窗口").Controls("Btn_货币类型").PerformClick()
+        Try
+            Dim t = Tables("货币类型")
+            Dim count = t.Rows.Count
+            Ctl("货币类型管理", "Btn_增加").PerformClick()
+            Assert.Equal(count + 1, t.Rows.Count)
+            Assert.InRange(CDate(t.Current("创建时间")), Now.AddMinutes(-1), Now)
+            Assert.True(Ctl("货币类型管理", "Txt_货币名称").Enabled)
+            Assert.Null(Ctl("货币类型管理", "Txt_货币名称").Value)
+            Assert.True(Ctl("货币类型管理", "Btn_确定").Visible)
+            Assert.False(Ctl("货币类型管理", "Btn_增加").Visible)
+            Assert.Equal(CDate(t.Current("创建时间")).ToString("yyyy年MM月dd日 HH:mm:ss"), Ctl("货币类型管理", "Txt_创建时间").Text)
+            Ctl("货币类型管理", "Txt_货币名称").Value = "测试币"
+            Ctl("货币类型管理", "Txt_汇率").Value = "6.5"
+            Assert.Equal("测试币", t.Current("货币名称"))
+            Assert.Equal(6.5, t.Current("汇率"))
+            Ctl("货币类型管理", "Btn_取消").PerformClick()
+            Assert.Equal(count, t.Rows.Count)
+            Assert.False(Ctl("货币类型管理", "Txt_货币名称").Enabled)
+            Assert.True(Ctl("货币类型管理", "Btn_增加").Visible)
+            Assert.False(t.AllowEdit)
+        Finally
+            Forms("货币类型管理").Close()
+        End Try
+    End Sub
+
+    Private Shared Function AddAccount(name As String, kind As String) As Foxtable.Row
+        Dim r = Tables("账户名称").AddNew()
+        r("账户名称") = name
+        r("基本账户") = kind
+        r("初始金额") = 10D
+        r("当前金额") = 1234.5D
+        DataTables("账户名称").Save()
+        Return r
+    End Function
+
+    Private Shared Function AccountRow(name As String) As WinForm.ListViewRow
+        Dim lv As WinForm.ListView = Ctl("账户名称管理", "LstViewAccount")
+        Return lv.Rows.FirstOrDefault(Function(x) CType(x.Tag, Foxtable.DataRow)("账户名称") = name)
+    End Function
+
+    <Fact>
+    Sub AccountListGroupsAccountsAndShowsTheConfiguredColumns()
+        Dim name = "现金账户" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        AddAccount(name, "现金")
+        Forms("账户名称管理").Open()
+        Try
+            Dim lv As WinForm.ListView = Ctl("账户名称管理", "LstViewAccount")
+            Assert.Equal(3, lv.Groups.Count)
+            Dim list = CType(lv.BaseControl, System.Windows.Forms.ListView)
+            Assert.Equal({"账户名称", "账户币种", "初始金额", "当前金额", "备注"}, list.Columns.Cast(Of ColumnHeader).Select(Function(c) c.Name).ToArray())
+            Dim row = AccountRow(name)
+            Assert.Equal("现金", row.Group)
+            Assert.Equal(1234.5D.ToString("C"), row("当前金额"))
+            lv.Current = row
+            Assert.Equal(name, Tables("账户名称").Current("账户名称"))
+            Ctl("账户名称管理", "Btn_增加").PerformClick()
+            Assert.False(lv.Enabled)
+            Assert.Null(Tables("账户名称").Current("账户名称"))
+            Assert.InRange(CDate(Tables("账户名称").Current("创建时间")), Now.AddMinutes(-1), Now)
+            Ctl("账户名称管理", "Btn_取消").PerformClick()
+            Assert.True(lv.Enabled)
+            Assert.False(DataTables("账户名称").HasChanges)
+        Finally
+            Forms("账户名称管理").Close()
+        End Try
+    End Sub
+
+    Private Shared Sub DeleteAccountWithLedger(keepLedger As Boolean)
+        Dim name = "O'删" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        AddAccount(name, "银行卡")
+        For Each spec In {New Object() {"账户名称", 1}, New Object() {"账户名称", 1}, New Object() {"收支基本类型", 4}}
+            Dim r = Tables("流水账").AddNew()
+            r(CStr(spec(0))) = name
+            r("流水账类型") = spec(1)
+        Next
+        DataTables("流水账").Save()
+        Dim quoted = name.Replace("'", "''")
+        Forms("账户名称管理").Open()
+        Try
+            CType(Ctl("账户名称管理", "LstViewAccount"), WinForm.ListView).Current = AccountRow(name)
+            Answer(DialogResult.Yes, If(keepLedger, DialogResult.No, DialogResult.Yes))
+            Ctl("账户名称管理", "Btn_删除").PerformClick()
+            Assert.Null(AccountRow(name))
+            Dim cmd As New SQLCommand With {.ConnectionName = "精英商务助理数据库", .CommandText = "Select Count(*) From {账户名称} Where [账户名称] = '" & quoted & "'"}
+            Assert.Equal(0L, CLng(cmd.ExecuteScalar()))
+            Assert.Equal(If(keepLedger, 2L, 0L), LedgerCount("[账户名称] = '" & quoted & "'"))
+            Assert.Equal(If(keepLedger, 1L, 0L), LedgerCount("[收支基本类型] = '" & quoted & "' And [流水账类型] = 4"))
+        Finally
+            Forms("账户名称管理").Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Sub DeletingAnAccountDeletesItsLedgerRowsOnYes()
+        DeleteAccountWithLedger(False)
+    End Sub
+
+    <Fact>
+    Sub DeletingAnAccountKeepsItsLedgerRowsOnNo()
+        DeleteAccountWithLedger(True)
+    End Sub
+
+    <Fact>
+    Sub IncomeTypeCancelRejectsTheEditAndLocksTheInputs()
+        Forms("收入支出类型管理").Open()
+        Try
+            Dim t = Tables("收入支出类型")
+            Dim count = t.Rows.Count
+            t.AllowEdit = True
+            t.AddNew()
+            Ctl("收入支出类型管理", "Txt_收入支出类型").Value = "餐饮"
+            Ctl("收入支出类型管理", "Btn_取消").PerformClick()
+            Assert.Equal(count, t.Rows.Count)
+            Assert.False(t.AllowEdit)
+            Assert.False(Ctl("收入支出类型管理", "Txt_收入支出类型").Enabled)
+            Assert.True(Ctl("收入支出类型管理", "Btn_增加").Visible)
+        Finally
+            Forms("收入支出类型管理").Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Sub LedgerWindowShowsTheLastMonthAndEntryCancelClosesIt()
+        Forms("流水账管理").Open()
+        Try
+            Assert.Equal(Date.Today, Ctl("流水账管理", "DatePk_结束日期").Value)
+            Assert.Equal(Date.Today.AddDays(-31), Ctl("流水账管理", "DatePk_开始日期").Value)
+            Assert.Equal("C", DataTables("流水账").DataCols("收入").Format)
+        Finally
+            Forms("流水账管理").Close()
+        End Try
+        Dim t = Tables("流水账")
+        Dim count = t.Rows.Count
+        Forms("流水账录入").Open()
+        t.AllowEdit = True
+        t.AddNew()
+        Ctl("流水账录入", "Comb_收入支出类型").Value = "工资"
+        Assert.Equal("工资", t.Current("收入支出类型"))
+        Ctl("流水账录入", "Comb_收支基本类型").Value = "收入"
+        Assert.Null(t.Current("收入支出类型"))
+        Ctl("流水账录入", "Btn_返回").PerformClick()
+        Assert.False(Forms("流水账录入").Opened)
+        Assert.Equal(count, t.Rows.Count)
+        Assert.Equal(0, Vars("g_EditFlag"))
+    End Sub
+
+    <Fact>
+    Sub RelationEditUnlocksTheInputsOfTheCurrentRelation()
+        Dim name = "关系" & Guid.NewGuid().ToString("N").Substring(0, 6)
+        Dim r = Tables("往来关系").AddNew()
+        r("关系名") = name
+        DataTables("往来关系").Save()
+        Forms("系统导航窗口").Controls("Btn_往来关系").PerformClick()
+        Try
+            Tables("往来关系").Position = r.Index
+            Assert.Equal(name, Ctl("往来关系管理", "Txt_关系名").Text)
+            Assert.False(Ctl("往来关系管理", "Txt_关系名").Enabled)
+            Ctl("往来关系管理", "Btn_修改").PerformClick()
+            Assert.True(Ctl("往来关系管理", "Txt_关系名").Enabled)
+            Assert.True(Ctl("往来关系管理", "Comb_关系").Enabled)
+            Assert.False(Ctl("往来关系管理", "Tbl_往来关系").Enabled)
+            Assert.True(Ctl("往来关系管理", "Btn_确定").Visible)
+            Assert.Equal(2, Vars("g_EditFlag"))
+            Assert.True(Tables("往来关系").AllowEdit)
+        Finally
+            Forms("往来关系管理").Close()
+            Tables("往来关系").AllowEdit = False
+        End Try
+    End Sub
+
+    <Fact>
+    Sub FamilyMemberAddWritesTheNewRowAndCancelRejectsIt()
+        Forms("家庭成员管理").Open()
+        Try
+            Dim t = Tables("家庭成员")
+            Dim count = t.Rows.Count
+            Ctl("家庭成员管理", "Btn_增加").PerformClick()
+            Assert.Equal(count + 1, t.Rows.Count)
+            Assert.InRange(CDate(t.Current("创建时间")), Now.AddMinutes(-1), Now)
+            Assert.True(Ctl("家庭成员管理", "DatePk_生日").Enabled)
+            Assert.True(Ctl("家庭成员管理", "Btn_取消").Visible)
+            Ctl("家庭成员管理", "Txt_家庭成员").Value = "小明"
+            Ctl("家庭成员管理", "DatePk_生日").Value = #2010-05-01#
+            Assert.Equal("小明", t.Current("家庭成员"))
+            Assert.Equal(#2010-05-01#, t.Current("生日"))
+            Ctl("家庭成员管理", "Btn_取消").PerformClick()
+            Assert.Equal(count, t.Rows.Count)
+            Assert.False(Ctl("家庭成员管理", "Txt_家庭成员").Enabled)
+            Assert.True(Ctl("家庭成员管理", "Tbl_家庭成员").Enabled)
+        Finally
+            Forms("家庭成员管理").Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Sub CompanyAddStampsTheReadOnlyCreationDate()
+        Forms("公司信息管理").Open()
+        Try
+            Ctl("公司信息管理", "Btn_增加").PerformClick()
+            Dim t = Tables("公司信息")
+            Assert.InRange(CDate(t.Current("创建日期")), Now.AddMinutes(-1), Now)
+            Assert.False(t.Cols("创建日期").AllowEdit)
+            Dim grid As DataGridView = Ctl("公司信息管理", "公司信息记录窗口").BaseControl
+            Dim line = grid.Rows.Cast(Of DataGridViewRow).First(Function(x) CStr(x.Tag) = "创建日期")
+            Assert.Equal(CDate(t.Current("创建日期")).ToString("yyyy年MM月dd日 HH:mm:ss"), line.Cells(1).Value)
+        Finally
+            Ctl("公司信息管理", "Btn_取消").PerformClick()
+        End Try
+        Assert.False(Forms("公司信息管理").Opened)
+        Assert.False(DataTables("公司信息").HasChanges)
+    End Sub
+End Class
