@@ -601,6 +601,7 @@ Namespace Foxtable
         ''' <summary>The display format of the column (a .NET format string), used by grids and bound inputs.</summary>
         Public Sub SetFormat(format As String)
             Base.ExtendedProperties("Format") = format
+            WinForm.Control.RefreshBound(Base)
             For Each t In Host.Tables.Where(Function(x) x.DataTable.Base Is Base.Table)
                 t.RefreshHeader()
             Next

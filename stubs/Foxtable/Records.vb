@@ -19,6 +19,15 @@ Namespace Foxtable
         End Function
     End Class
 
+    Partial Public Class Table
+        ''' <summary>The table's columns, shown or hidden (not the system columns), as Cols lists them.</summary>
+        Friend ReadOnly Property ColumnNames As List(Of String)
+            Get
+                Return _dataTable.Base.Columns.Cast(Of System.Data.DataColumn).Select(Function(c) c.ColumnName).Where(Function(n) Not n.StartsWith("_")).ToList()
+            End Get
+        End Property
+    End Class
+
     Partial Public Class MainWindow
         ''' <summary>Puts a table's grid back on its page after a form showed it.</summary>
         Friend Sub ReturnGrid(t As Table)
@@ -59,6 +68,17 @@ Namespace Foxtable
 End Namespace
 
 Namespace Foxtable.WinForm
+
+    Partial Public Class Control
+        ''' <summary>Shows again the inputs of open forms bound to a column (after its format changed).</summary>
+        Friend Shared Sub RefreshBound(column As System.Data.DataColumn)
+            For Each f In Host.Forms.Where(Function(x) x.Opened)
+                For Each c In f.Controls.Where(Function(x) x.BoundColumn Is column)
+                    c.RefreshFromRow()
+                Next
+            Next
+        End Sub
+    End Class
 
     Partial Public Class Form
         Private Shared Function ThemeColor(themeName As String) As Color

@@ -397,16 +397,16 @@ Namespace Foxtable
         End Property
         Default Public ReadOnly Property Item(index As Integer) As Col
             Get
-                Return New Col(_table, _table.VisibleColumns(index))
+                Return New Col(_table, _table.ColumnNames(index))
             End Get
         End Property
         Public ReadOnly Property Count As Integer
             Get
-                Return _table.VisibleColumns.Count
+                Return _table.ColumnNames.Count
             End Get
         End Property
         Public Function GetEnumerator() As IEnumerator(Of Col) Implements IEnumerable(Of Col).GetEnumerator
-            Return _table.VisibleColumns.Select(Function(n) New Col(_table, n)).ToList().GetEnumerator()
+            Return _table.ColumnNames.Select(Function(n) New Col(_table, n)).ToList().GetEnumerator()
         End Function
         Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
             Return GetEnumerator()

@@ -370,7 +370,17 @@ Namespace Foxtable.WinForm
             End Get
         End Property
 
+        Private _formatString As String
+        ''' <summary>The display format of the value (else the bound column's format).</summary>
         Public Property FormatString As String
+            Get
+                Return _formatString
+            End Get
+            Set(value As String)
+                _formatString = value
+                RefreshFromRow()
+            End Set
+        End Property
 
         ''' <summary>The input's value; Nothing when it is empty.</summary>
         Public Property Value As Object

@@ -222,6 +222,40 @@ Public Class RecordWindowTests
     End Sub
 
     <Fact>
+    Sub RelationWidthSettingsRegisterEveryColumnAlsoTheHiddenOnes()
+        Forms("系统导航窗口").Controls("Btn_往来关系").PerformClick()
+        Try
+            Ctl("往来关系管理", "Btn_列宽设置").PerformClick()
+        Finally
+            Forms("往来关系管理").Close()
+        End Try
+        Dim cmd As New SQLCommand With {.ConnectionName = "精英商务助理数据库", .CommandText = "Select * From {表列宽设置} Where [表名称] = '往来关系' Order By [_SortKey]"}
+        Dim rows = cmd.ExecuteReader().DataRows.ToList()
+        Assert.Equal({"关系名", "关系", "手机", "电话", "传真", "邮件", "地址", "创建时间", "更新时间"}, rows.Select(Function(r) CStr(r("列名"))).ToArray())
+        Assert.All(rows, Sub(r)
+                             Assert.True(CBool(r("显隐")))
+                             Assert.Equal(100L, CLng(r("宽度")))
+                         End Sub)
+    End Sub
+
+    <Fact>
+    Sub CurrencyDeleteAsksAndDeletesTheCurrentRow()
+        Dim r = Tables("货币类型").AddNew()
+        r("货币名称") = "待删币"
+        DataTables("货币类型").Save()
+        Forms("系统导航窗口").Controls("Btn_货币类型").PerformClick()
+        Try
+            Tables("货币类型").Position = r.Index
+            Answer(DialogResult.Yes)
+            Ctl("货币类型管理", "Btn_删除").PerformClick()
+            Assert.Equal(Foxtable.DataRowState.Deleted, r.DataRow.RowState)
+        Finally
+            Forms("货币类型管理").Close()
+            DataTables("货币类型").RejectChanges()
+        End Try
+    End Sub
+
+    <Fact>
     Sub FamilyMemberAddWritesTheNewRowAndCancelRejectsIt()
         Forms("家庭成员管理").Open()
         Try
