@@ -107,6 +107,8 @@ Public Class RecordWindowTests
             lv.Current = row
             Assert.Equal(name, Tables("账户名称").Current("账户名称"))
             Ctl("账户名称管理", "Btn_增加").PerformClick()
+            Ctl("账户名称管理", "Comb_基本账户").OpenDropDown()
+            Assert.Equal("现金|银行卡|信用卡", Ctl("账户名称管理", "Comb_基本账户").ComboList)
             Assert.False(lv.Enabled)
             Assert.Null(Tables("账户名称").Current("账户名称"))
             Assert.InRange(CDate(Tables("账户名称").Current("创建时间")), Now.AddMinutes(-1), Now)
