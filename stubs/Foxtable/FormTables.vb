@@ -33,7 +33,9 @@ Namespace Foxtable
     Partial Public Class MainWindow
         ''' <summary>Puts a table's grid back on its tab.</summary>
         Friend Sub ReturnGrid(t As Table)
-            If _tabs.TabPages.ContainsKey(t.Name) Then _tabs.TabPages(t.Name).Controls.Add(t.Grid)
+            If Not _tabs.TabPages.ContainsKey(t.Name) Then Return
+            t.Grid.Dock = SWF.DockStyle.Fill
+            _tabs.TabPages(t.Name).Controls.Add(t.Grid)
         End Sub
     End Class
 
@@ -41,7 +43,9 @@ Namespace Foxtable
         Private Shared Function FormTable(form As WinForm.Form, x As XElement) As WinForm.Control
             Dim source = x.@table
             If x.@main = "True" Then
+                If Not Host.DataTables.Contains(source) Then Host.DataTables.Load(source)
                 Dim main = Host.Tables(source)
+                If x.Name.LocalName = "RecordGrid" Then Return New WinForm.RecordGrid(form, x.@name, main)
                 AddHandler form.BaseForm.FormClosed, Sub() Host.MainForm.ReturnGrid(main)
                 Return New WinForm.TableControl(form, x.@name, main)
             End If

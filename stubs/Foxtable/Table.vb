@@ -94,6 +94,8 @@ Namespace Foxtable
                         .AllowUserToDeleteRows = False, .ReadOnly = Not _allowEdit, .Dock = DockStyle.Fill, .DataSource = Source}
                     AddHandler _grid.DataBindingComplete, Sub() RefreshHeader()
                     AddHandler _grid.Enter, Sub() Host.LastTable = Me
+                    AddHandler _grid.CellFormatting, AddressOf FormatCell
+                    AddHandler _grid.Paint, Sub() ApplyAreaStyles()
                     AddHandler _grid.CellBeginEdit, Sub(s, a)
                                                         Dim e As New RowColEventArgs(Me)
                                                         Host.RaiseTableEvent(_dataTable.Name, "PrepareEdit", e)
@@ -384,16 +386,16 @@ Namespace Foxtable
         End Property
         Default Public ReadOnly Property Item(index As Integer) As Col
             Get
-                Return New Col(_table, _table.VisibleColumns(index))
+                Return New Col(_table, _table.ColumnNames(index))
             End Get
         End Property
         Public ReadOnly Property Count As Integer
             Get
-                Return _table.VisibleColumns.Count
+                Return _table.ColumnNames.Count
             End Get
         End Property
         Public Function GetEnumerator() As IEnumerator(Of Col) Implements IEnumerable(Of Col).GetEnumerator
-            Return _table.DataTable.Base.Columns.Cast(Of DataColumn).Where(Function(c) Not c.ColumnName.StartsWith("_")).Select(Function(c) New Col(_table, c.ColumnName)).ToList().GetEnumerator()
+            Return _table.ColumnNames.Select(Function(n) New Col(_table, n)).ToList().GetEnumerator()
         End Function
         Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
             Return GetEnumerator()
