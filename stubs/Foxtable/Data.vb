@@ -429,7 +429,7 @@ Namespace Foxtable
         End Sub
 
         Public Sub BuildHeader()
-            For Each t In Host.Tables.Where(Function(x) x.DataTable Is Me)
+            For Each t In Host.Tables.All.Where(Function(x) x.DataTable Is Me)
                 t.RefreshHeader()
             Next
         End Sub
@@ -601,7 +601,7 @@ Namespace Foxtable
         ''' <summary>The display format of the column (a .NET format string), used by grids and bound inputs.</summary>
         Public Sub SetFormat(format As String)
             Base.ExtendedProperties("Format") = format
-            For Each t In Host.Tables.Where(Function(x) x.DataTable.Base Is Base.Table)
+            For Each t In Host.Tables.All.Where(Function(x) x.DataTable.Base Is Base.Table)
                 t.RefreshHeader()
             Next
         End Sub

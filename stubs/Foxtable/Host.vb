@@ -140,11 +140,11 @@ Namespace Foxtable
             If MainForm IsNot Nothing Then MainForm.RemoveTable(t)
         End Sub
 
-        ''' <summary>The table whose grid has the focus, else the main window's.</summary>
+        ''' <summary>The table whose grid has the focus, else the one the user entered last, else the main window's.</summary>
         Friend Shared ReadOnly Property CurrentTable As Table
             Get
-                Dim focused = Tables.FirstOrDefault(Function(t) t.Grid.ContainsFocus)
-                Return If(focused, MainForm.ShownTable)
+                Dim focused = Tables.All.FirstOrDefault(Function(t) t.Grid.ContainsFocus)
+                Return If(focused, If(LastEnteredTable(), MainForm.ShownTable))
             End Get
         End Property
 

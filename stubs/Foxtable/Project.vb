@@ -99,6 +99,8 @@ Namespace Foxtable
                     If x.Element("Panel2") IsNot Nothing Then BuildChildren(form, x.Element("Panel2"), s.Panel2.BaseControl)
                 ElseIf TypeOf c Is WinForm.Panel Then
                     BuildChildren(form, x, b)
+                ElseIf TypeOf c Is WinForm.TreeView AndAlso x.@table IsNot Nothing Then
+                    BuildTree(form, DirectCast(c, WinForm.TreeView), x)
                 End If
                 If x.@bind IsNot Nothing Then Bind(c, x.@bind)
                 HookEvents(c, x)

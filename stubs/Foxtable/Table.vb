@@ -34,7 +34,7 @@ Namespace Foxtable
         End Sub
 
         Public Function GetEnumerator() As IEnumerator(Of Table) Implements IEnumerable(Of Table).GetEnumerator
-            Return _list.ToList().GetEnumerator()
+            Return OpenTables().GetEnumerator()
         End Function
 
         Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
@@ -98,6 +98,7 @@ Namespace Foxtable
                                                         Host.RaiseTableEvent(_dataTable.Name, "PrepareEdit", e)
                                                         a.Cancel = e.Cancel
                                                     End Sub
+                    AddHandler _grid.Enter, Sub() Host.LastTable = Me
                     AddHandler _grid.CellClick, Sub() Host.RaiseTableEvent(_dataTable.Name, "Click", New CellClickEventArgs(Me))
                     AddHandler _grid.CellDoubleClick, Sub() Host.RaiseTableEvent(_dataTable.Name, "DoubleClick", New CellClickEventArgs(Me))
                     AddHandler _grid.KeyUp, Sub(s, a) Host.RaiseTableEvent(_dataTable.Name, "KeyUp", New KeyEventArgs(a, Me))
