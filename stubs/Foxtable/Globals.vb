@@ -314,6 +314,7 @@ Namespace Foxtable.RibbonMenu
         End Property
         Public Sub Show(control As Object, x As Integer, y As Integer)
             Dim c As Control = If(TypeOf control Is Control, DirectCast(control, Control), control.BaseControl)
+            ShownOn = TryCast(control, WinForm.Control)
             Strip.Show(c, New System.Drawing.Point(x, y))
         End Sub
     End Class

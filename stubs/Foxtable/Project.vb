@@ -35,6 +35,7 @@ Namespace Foxtable
             Next
             For Each m In _xml.Elements("ContextMenu")
                 Menus.Add(New RibbonMenu.ContextMenu(m.@name, m.Elements("Item").Select(Function(i) i.@name)))
+                Menus.Last().HookItems(m)
             Next
             If System.IO.Directory.Exists(folder & "forms") Then
                 For Each f In System.IO.Directory.GetFiles(folder & "forms", "*.xml")

@@ -111,14 +111,17 @@ Public Class SystemToolsTests
     End Sub
 
     <Fact>
-    Sub MovingATableNodeUpStoresTheNodeIndexes()
+    Sub MovingATableNodeUpFromItsMenuStoresTheNodeIndexes()
         Forms("表列宽设置").Open()
         Dim f = Forms("表列宽设置")
         Dim tree As TreeView = f.Controls("Trv_列宽设置目录表").BaseControl
         Dim second = tree.Nodes(0).Nodes(1)
         Dim first = tree.Nodes(0).Nodes(0)
         tree.SelectedNode = second
-        f.Controls("Btn_目录上移").PerformClick()
+        GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tree, New Object() {New MouseEventArgs(MouseButtons.Right, 1, 10, 10, 0)})
+        Dim menu As ContextMenuStrip = GetType(RibbonMenu.ContextMenu).GetField("Strip", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(ContextMenus("列表宽弹出菜单"))
+        Assert.True(menu.Visible)
+        menu.Items("上移").PerformClick()
         Assert.Equal(0, second.Index)
         Dim index = Function(n As TreeNode) CLng(Stored("SELECT max([节点索引]) FROM [表列宽设置] WHERE [表名称] = '" & n.Text & "'", "精英商务助理数据库"))
         Assert.Equal(0L, index(second))
