@@ -429,7 +429,7 @@ Namespace Foxtable
         End Sub
 
         Public Sub BuildHeader()
-            For Each t In Host.Tables.Where(Function(x) x.DataTable Is Me)
+            For Each t In Host.Tables.All.Where(Function(x) x.DataTable Is Me)
                 t.RefreshHeader()
             Next
         End Sub
@@ -609,7 +609,7 @@ Namespace Foxtable
         Public Sub SetFormat(format As String)
             Base.ExtendedProperties("Format") = format
             WinForm.Control.RefreshBound(Base)
-            For Each t In Host.Tables.Where(Function(x) x.DataTable.Base Is Base.Table)
+            For Each t In Host.Tables.All.Where(Function(x) x.DataTable.Base Is Base.Table)
                 t.RefreshHeader()
             Next
         End Sub

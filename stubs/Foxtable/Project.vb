@@ -35,6 +35,7 @@ Namespace Foxtable
             Next
             For Each m In _xml.Elements("ContextMenu")
                 Menus.Add(New RibbonMenu.ContextMenu(m.@name, m.Elements("Item").Select(Function(i) i.@name)))
+                Menus.Last().HookItems(m)
             Next
             If System.IO.Directory.Exists(folder & "forms") Then
                 For Each f In System.IO.Directory.GetFiles(folder & "forms", "*.xml")
@@ -100,6 +101,8 @@ Namespace Foxtable
                     If x.Element("Panel2") IsNot Nothing Then BuildChildren(form, x.Element("Panel2"), s.Panel2.BaseControl)
                 ElseIf TypeOf c Is WinForm.Panel Then
                     BuildChildren(form, x, b)
+                ElseIf TypeOf c Is WinForm.TreeView AndAlso x.@table IsNot Nothing Then
+                    BuildTree(form, DirectCast(c, WinForm.TreeView), x)
                 End If
                 If x.@bind IsNot Nothing Then Bind(c, x.@bind)
                 HookEvents(c, x)

@@ -34,7 +34,7 @@ Namespace Foxtable
         End Sub
 
         Public Function GetEnumerator() As IEnumerator(Of Table) Implements IEnumerable(Of Table).GetEnumerator
-            Return _list.ToList().GetEnumerator()
+            Return OpenTables().GetEnumerator()
         End Function
 
         Private Function GetEnumerator1() As IEnumerator Implements IEnumerable.GetEnumerator
