@@ -243,14 +243,7 @@ Namespace Foxtable
             If changes Is Nothing Then Return
             Using cn = Host.Connections.Open(ConnectionName), tr = cn.BeginTransaction()
                 For Each r As System.Data.DataRow In Base.Rows.Cast(Of System.Data.DataRow).ToList()
-                    Select Case r.RowState
-                        Case System.Data.DataRowState.Deleted
-                            Exec(cn, "DELETE FROM " & Quoted() & " WHERE [_Identify] = @id", "@id", r("_Identify", DataRowVersion.Original))
-                        Case System.Data.DataRowState.Added
-                            Insert(cn, r)
-                        Case System.Data.DataRowState.Modified
-                            Update(cn, r)
-                    End Select
+                    WriteRow(cn, r)
                 Next
                 tr.Commit()
             End Using
@@ -263,18 +256,23 @@ Namespace Foxtable
         Friend Sub SaveRow(r As System.Data.DataRow)
             If ConnectionName Is Nothing Then r.AcceptChanges() : Return
             Using cn = Host.Connections.Open(ConnectionName)
-                Select Case r.RowState
-                    Case System.Data.DataRowState.Deleted
-                        Exec(cn, "DELETE FROM " & Quoted() & " WHERE [_Identify] = @id", "@id", r("_Identify", DataRowVersion.Original))
-                    Case System.Data.DataRowState.Added
-                        Insert(cn, r)
-                    Case System.Data.DataRowState.Modified
-                        Update(cn, r)
-                End Select
+                WriteRow(cn, r)
             End Using
             Loading = True
             r.AcceptChanges()
             Loading = False
+        End Sub
+
+        ''' <summary>Writes a row's pending change (delete, insert or update) to the data source.</summary>
+        Private Sub WriteRow(cn As SqliteConnection, r As System.Data.DataRow)
+            Select Case r.RowState
+                Case System.Data.DataRowState.Deleted
+                    Exec(cn, "DELETE FROM " & Quoted() & " WHERE [_Identify] = @id", "@id", r("_Identify", DataRowVersion.Original))
+                Case System.Data.DataRowState.Added
+                    Insert(cn, r)
+                Case System.Data.DataRowState.Modified
+                    Update(cn, r)
+            End Select
         End Sub
 
         Private Function DataColumns() As List(Of DataColumn)

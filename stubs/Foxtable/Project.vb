@@ -168,12 +168,7 @@ Namespace Foxtable
             For Each a In x.Attributes()
                 Dim ev = a.Name.LocalName
                 Select Case ev
-                    Case "Click"
-                        If TypeOf c Is WinForm.Button Then
-                            AddHandler b.Click, Sub() Host.RaiseControlEvent(c, ev, New ControlEventArgs(f, c))
-                        Else
-                            AddHandler b.Click, Sub() Host.RaiseControlEvent(c, ev, New ControlEventArgs(f, c))
-                        End If
+                    Case "Click" : AddHandler b.Click, Sub() Host.RaiseControlEvent(c, ev, New ControlEventArgs(f, c))
                     Case "DoubleClick" : AddHandler b.DoubleClick, Sub() Host.RaiseControlEvent(c, ev, New ControlEventArgs(f, c))
                     Case "TextChanged" : AddHandler b.TextChanged, Sub() If Not c.Refreshing Then Host.RaiseControlEvent(c, ev, New ControlEventArgs(f, c))
                     Case "Enter" : AddHandler b.Enter, Sub() Host.RaiseControlEvent(c, ev, New ControlEventArgs(f, c))
