@@ -82,6 +82,8 @@ Namespace Foxtable
                 Dim b = c.BaseControl
                 If x.@text IsNot Nothing AndAlso TypeOf c IsNot WinForm.TableControl Then b.Text = x.@text
                 If x.@dock IsNot Nothing Then
+                    If x.@w IsNot Nothing Then b.Width = CInt(x.@w)
+                    If x.@h IsNot Nothing Then b.Height = CInt(x.@h)
                     b.Dock = CType([Enum].Parse(GetType(DockStyle), x.@dock), DockStyle)
                 Else
                     b.SetBounds(CInt(If(x.@x, "0")), CInt(If(x.@y, "0")), CInt(If(x.@w, "100")), CInt(If(x.@h, "24")))
