@@ -269,8 +269,15 @@ Namespace Foxtable.WinForm
             End Try
         End Sub
 
+        ''' <summary>The value the input writes to its column: its text in the column's type (Nothing when empty).</summary>
         Friend Overridable Function ValueForColumn() As Object
-            Return Nothing
+            Return Convert(BaseControl.Text)
+        End Function
+
+        ''' <summary>An input's text as its value: Nothing when empty, else in the bound column's type.</summary>
+        Friend Function TextValue() As Object
+            If BaseControl.Text = "" Then Return Nothing
+            Return If(BoundColumn Is Nothing, BaseControl.Text, Convert(BaseControl.Text))
         End Function
 
         ''' <summary>Shows the bound column's value of the current row.</summary>
@@ -389,8 +396,7 @@ Namespace Foxtable.WinForm
         ''' <summary>The input's value; Nothing when it is empty.</summary>
         Public Property Value As Object
             Get
-                If Box.Text = "" Then Return Nothing
-                Return If(BoundColumn Is Nothing, Box.Text, Convert(Box.Text))
+                Return TextValue()
             End Get
             Set(value As Object)
                 Box.Text = Display(value)
@@ -413,9 +419,6 @@ Namespace Foxtable.WinForm
             End Set
         End Property
 
-        Friend Overrides Function ValueForColumn() As Object
-            Return Convert(Box.Text)
-        End Function
         Friend Overrides Sub ShowValue(v As Object)
             Box.Text = Display(v)
         End Sub
@@ -436,8 +439,7 @@ Namespace Foxtable.WinForm
 
         Public Property Value As Object
             Get
-                If Box.Text = "" Then Return Nothing
-                Return If(BoundColumn Is Nothing, Box.Text, Convert(Box.Text))
+                Return TextValue()
             End Get
             Set(value As Object)
                 Box.Text = If(value Is Nothing, "", CStr(value))
@@ -482,9 +484,6 @@ Namespace Foxtable.WinForm
             Box.DroppedDown = True
         End Sub
 
-        Friend Overrides Function ValueForColumn() As Object
-            Return Convert(Box.Text)
-        End Function
         Friend Overrides Sub ShowValue(v As Object)
             Box.Text = If(v Is Nothing, "", CStr(v))
         End Sub

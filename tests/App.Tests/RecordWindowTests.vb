@@ -14,31 +14,6 @@ Public Class RecordWindowTests
         If DataTables.Contains("公司信息") Then DataTables.Unload("公司信息")
     End Sub
 
-    ''' <summary>Answers the next message boxes in turn as a user would, pressing the button of each answer
-    ''' (found by its result or, as Mono's message box sets none on some buttons, by its text).</summary>
-    Private Shared Sub Answer(ParamArray answers As DialogResult())
-        Dim t As New Threading.Thread(
-            Sub()
-                Dim done As New HashSet(Of System.Windows.Forms.Form)
-                For Each a In answers
-                    Dim box As System.Windows.Forms.Form = Nothing
-                    Dim until = Now.AddSeconds(20)
-                    While box Is Nothing AndAlso Now < until
-                        Threading.Thread.Sleep(50)
-                        box = Application.OpenForms.Cast(Of System.Windows.Forms.Form).FirstOrDefault(Function(f) f.GetType().Name = "MessageBoxForm" AndAlso f.Visible AndAlso Not done.Contains(f))
-                    End While
-                    If box Is Nothing Then Return
-                    done.Add(box)
-                    Dim answer = a
-                    box.Invoke(Sub()
-                                   Dim b = box.Controls.OfType(Of System.Windows.Forms.Button).First(Function(x) x.DialogResult = answer OrElse x.Text.Replace("&", "") = answer.ToString())
-                                   b.PerformClick()
-                               End Sub)
-                Next
-            End Sub) With {.IsBackground = True}
-        t.Start()
-    End Sub
-
     Private Shared Function Ctl(form As String, name As String) As Object
         Return Forms(form).Controls(name)
     End Function
@@ -133,7 +108,7 @@ Public Class RecordWindowTests
         Forms("账户名称管理").Open()
         Try
             CType(Ctl("账户名称管理", "LstViewAccount"), WinForm.ListView).Current = AccountRow(name)
-            Answer(DialogResult.Yes, If(keepLedger, DialogResult.No, DialogResult.Yes))
+            DialogAnswers.Answer("Yes", If(keepLedger, "No", "Yes"))
             Ctl("账户名称管理", "Btn_删除").PerformClick()
             Assert.Null(AccountRow(name))
             Dim cmd As New SQLCommand With {.ConnectionName = "精英商务助理数据库", .CommandText = "Select Count(*) From {账户名称} Where [账户名称] = '" & quoted & "'"}
@@ -248,7 +223,7 @@ Public Class RecordWindowTests
         Forms("系统导航窗口").Controls("Btn_货币类型").PerformClick()
         Try
             Tables("货币类型").Position = r.Index
-            Answer(DialogResult.Yes)
+            DialogAnswers.Answer("Yes")
             Ctl("货币类型管理", "Btn_删除").PerformClick()
             Assert.Equal(Foxtable.DataRowState.Deleted, r.DataRow.RowState)
         Finally

@@ -17,25 +17,6 @@ Public Class StatisticsTests
     End Function
 
     ''' <summary>Answers the next file dialog as a user does: types the file name and presses its OK button.</summary>
-    Private Shared Sub AnswerFileDialog(fileName As String)
-        Dim timer As New SWF.Timer With {.Interval = 200}
-        AddHandler timer.Tick, Sub()
-                                   For Each f In SWF.Application.OpenForms.Cast(Of SWF.Form).ToList()
-                                       Dim box = AllControls(f).OfType(Of SWF.ComboBox).FirstOrDefault(Function(c) c.GetType() Is GetType(SWF.ComboBox) AndAlso c.DropDownStyle = SWF.ComboBoxStyle.DropDown)
-                                       If box Is Nothing OrElse f.AcceptButton Is Nothing Then Continue For
-                                       timer.Stop()
-                                       box.Text = fileName
-                                       f.AcceptButton.PerformClick()
-                                       Return
-                                   Next
-                               End Sub
-        timer.Start()
-    End Sub
-
-    Private Shared Function AllControls(c As SWF.Control) As IEnumerable(Of SWF.Control)
-        Return c.Controls.Cast(Of SWF.Control).SelectMany(Function(x) {x}.Concat(AllControls(x)))
-    End Function
-
     <Fact>
     Sub SummaryWindowOpensOnThisMonthWithTheLedgerRows()
         AddLedgerRow("汇总明细测试", 88.5D)
@@ -55,7 +36,7 @@ Public Class StatisticsTests
         Dim f = Forms("收支汇总明细")
         f.Open()
         Dim file = IO.Path.Combine(IO.Path.GetTempPath(), "明细-" & Guid.NewGuid().ToString("N") & ".pdf")
-        AnswerFileDialog(file)
+        DialogAnswers.Answer("Save|" & file)
         f.Controls("Btn_导出PDF").PerformClick()
         f.Close()
         Assert.Equal(file, Host.Launched(0))

@@ -5,22 +5,6 @@ Public Class SystemToolsTests
         TestProject.Open()
     End Sub
 
-    ''' <summary>Answers the next message box as a user would, pressing the button that gives this result.</summary>
-    Private Shared Sub Answer(result As DialogResult)
-        Dim timer As New Timer With {.Interval = 100}
-        AddHandler timer.Tick, Sub()
-                                   For Each f As Form In Application.OpenForms
-                                       Dim b = f.Controls.OfType(Of Button).FirstOrDefault(Function(x) x.Text.Replace("&", "") = result.ToString())
-                                       If f.Modal AndAlso b IsNot Nothing Then
-                                           timer.Stop()
-                                           b.PerformClick()
-                                           Return
-                                       End If
-                                   Next
-                               End Sub
-        timer.Start()
-    End Sub
-
     Private Shared Function Stored(sql As String, Optional connection As String = "") As Object
         Return New SQLCommand With {.CommandText = sql, .ConnectionName = connection}.ExecuteScalar()
     End Function
@@ -59,7 +43,7 @@ Public Class SystemToolsTests
         f.Controls("Btn_上移").PerformClick()
         Assert.Equal(before(1), t.Rows(0)("名称"))
         Assert.Equal(0, t.Position)
-        Answer(DialogResult.No)
+        DialogAnswers.Answer("No")
         f.Controls("Btn_关闭").PerformClick()
         Assert.False(f.Opened)
         Assert.False(DataTables("词典").HasChanges)
@@ -73,7 +57,7 @@ Public Class SystemToolsTests
         Dim r = Tables("系统词典_关系").AddNew()
         r("类别") = "关系"
         r("名称") = "邻居"
-        Answer(DialogResult.Yes)
+        DialogAnswers.Answer("Yes")
         f.Controls("Btn_关闭").PerformClick()
         Assert.False(f.Opened)
         Assert.EndsWith("|邻居", StoredNames("关系"))

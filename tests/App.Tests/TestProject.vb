@@ -6,6 +6,8 @@ Public Module TestProject
         If _opened Then Return
         _opened = True
         Environment.SetEnvironmentVariable("FOXTABLE_NO_SHELL", "1")
+        ' Mono's file dialogs start in the desktop folder and refuse to answer while it is missing.
+        IO.Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory))
         Dim dir = AppDomain.CurrentDomain.BaseDirectory
         While Not IO.File.Exists(IO.Path.Combine(dir, "project", "project.xml"))
             dir = IO.Path.GetDirectoryName(dir.TrimEnd(IO.Path.DirectorySeparatorChar))
