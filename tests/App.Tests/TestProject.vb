@@ -8,7 +8,7 @@ Public Module TestProject
         Environment.SetEnvironmentVariable("FOXTABLE_NO_SHELL", "1")
         ' Mono's file dialogs start in the desktop folder and refuse to answer while it is missing.
         IO.Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory))
-        Dim dir = AppDomain.CurrentDomain.BaseDirectory
+        Dim dir = IO.Path.GetDirectoryName(GetType(TestProject).Assembly.Location)
         While Not IO.File.Exists(IO.Path.Combine(dir, "project", "project.xml"))
             dir = IO.Path.GetDirectoryName(dir.TrimEnd(IO.Path.DirectorySeparatorChar))
         End While
