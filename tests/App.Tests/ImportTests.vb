@@ -35,8 +35,7 @@ Public Class ImportTests
 
     ''' <summary>Opens the sheet list as the mouse does.</summary>
     Private Sub OpenSheetList()
-        GetType(System.Windows.Forms.ComboBox).GetMethod("OnDropDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
-            Invoke(_form.Controls("Comb_表单").BaseControl, New Object() {EventArgs.Empty})
+        TestProject.Raise(_form.Controls("Comb_表单").BaseControl, "OnDropDown", EventArgs.Empty)
     End Sub
 
     <Fact>

@@ -72,8 +72,7 @@ Public Class MemoTests
         Dim rightClick = Sub(id As Integer)
                              Functions.Execute("递归查找备忘录父节点", id)
                              Functions.Execute("展开备忘录节点")
-                             GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
-                                 Invoke(MemoTree.BaseControl, New Object() {New MouseEventArgs(MouseButtons.Right, 1, 5, 5, 0)})
+                             TestProject.Raise(MemoTree.BaseControl, "OnMouseUp", New MouseEventArgs(MouseButtons.Right, 1, 5, 5, 0))
                              strip.Close()
                          End Sub
         ReloadTree()
@@ -139,7 +138,7 @@ Public Class MemoTests
         rtb.Text = "select me"
         rtb.Select(0, 0)
         Dim keys As New KeyEventArgs(Windows.Forms.Keys.Control Or Windows.Forms.Keys.W)
-        GetType(Control).GetMethod("OnKeyDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(rtb, New Object() {keys})
+        TestProject.Raise(rtb, "OnKeyDown", keys)
         Assert.True(keys.SuppressKeyPress)
         Assert.Equal(rtb.TextLength, rtb.SelectionLength)
     End Sub

@@ -28,7 +28,7 @@ Public Class StartTests
         Forms("系统导航窗口").Controls("Btn_关于我们").PerformClick()
         Assert.True(Forms("关于我们窗口").Opened)
         Assert.Equal("2.00 Build20250329 标准版", Forms("关于我们窗口").Controls("LblVersion").Text)
-        TestProject.Click(Forms("关于我们窗口").Controls("Lbl_邮件").BaseControl)
+        TestProject.Raise(Forms("关于我们窗口").Controls("Lbl_邮件").BaseControl, "OnClick", EventArgs.Empty)
         Assert.Equal("mailto:service@support.example", Host.Launched(0))
         Forms("关于我们窗口").Close()
     End Sub

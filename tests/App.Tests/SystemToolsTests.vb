@@ -102,7 +102,7 @@ Public Class SystemToolsTests
         Dim second = tree.Nodes(0).Nodes(1)
         Dim first = tree.Nodes(0).Nodes(0)
         tree.SelectedNode = second
-        GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(tree, New Object() {New MouseEventArgs(MouseButtons.Right, 1, 10, 10, 0)})
+        TestProject.Raise(tree, "OnMouseUp", New MouseEventArgs(MouseButtons.Right, 1, 10, 10, 0))
         Dim menu As ContextMenuStrip = GetType(RibbonMenu.ContextMenu).GetField("Strip", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(ContextMenus("列表宽弹出菜单"))
         Assert.True(menu.Visible)
         menu.Items("上移").PerformClick()

@@ -17,9 +17,9 @@ Public Module TestProject
         Host.Open(copy)
     End Sub
 
-    ''' <summary>Clicks a control as the mouse does.</summary>
-    Public Sub Click(c As System.Windows.Forms.Control)
-        GetType(System.Windows.Forms.Control).GetMethod("OnClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, New Object() {EventArgs.Empty})
+    ''' <summary>Raises a control's event as the mouse or keyboard does, through its protected On… method.</summary>
+    Public Sub Raise(c As System.Windows.Forms.Control, onMethod As String, e As EventArgs)
+        c.GetType().GetMethod(onMethod, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, New Object() {e})
     End Sub
 
     Private Sub CopyFolder(source As String, target As String)
