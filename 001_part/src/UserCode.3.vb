@@ -477,7 +477,7 @@ Partial Public Module UserCode
             End If
         Next
         ' Closing the list with "|" makes every target name appear as "|name|", so the check below
-        ' can look for "title|". For columns 姓名 and 电话 the list becomes "|姓名|电话|". Concatenating
+        ' can look for "|title|". For columns 姓名 and 电话 the list becomes "|姓名|电话|". Concatenating
         ' onto the unassigned string starts from an empty string.
         tmpTitleField = tmpTitleField & "|"
 
@@ -486,11 +486,11 @@ Partial Public Module UserCode
         ImportTable.DataTable.Save()
 
         ' Pre-fill 接收字段 where a spreadsheet title equals a target column name. For a source title
-        ' "电话", "电话|" is found in "|姓名|电话|", so 接收字段 becomes "电话". These assignments run after
+        ' "电话", "|电话|" is found in "|姓名|电话|", so 接收字段 becomes "电话"; "地址" matches no "|家庭地址|". These assignments run after
         ' Save and stay as pending changes of the import table.
         For Each trow In ImportTable.Rows
             tmpTitle = trow("来源字段")
-            strComb = trow("来源字段") & "|"
+            strComb = "|" & trow("来源字段") & "|"
             If tmpTitleField.Contains(strComb) = True Then
                 trow("接收字段") = tmpTitle
             End If

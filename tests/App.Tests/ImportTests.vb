@@ -40,13 +40,13 @@ Public Class ImportTests
 
     <Fact>
     Sub ChoosingASheetListsItsTitlesAndMatchesEqualNames()
-        ChooseFile(Workbook(".xls", {"手机", "外号", "备注"}, {"甲", "乙"}))
+        ChooseFile(Workbook(".xls", {"手机", "地址", "备注"}, {"甲", "乙"}))
         OpenSheetList()
         Dim combo As WinForm.ComboBox = _form.Controls("Comb_表单")
         Assert.Equal({"表1", "表2"}, combo.Items.Cast(Of Object).Select(Function(x) CStr(x)).ToArray())
         combo.SelectedIndex = 0
         Dim t As Foxtable.Table = _form.Controls("TblImport").Table
-        Assert.Equal({"手机", "外号", "备注"}, t.Rows.Select(Function(r) CStr(r("来源字段"))).ToArray())
+        Assert.Equal({"手机", "地址", "备注"}, t.Rows.Select(Function(r) CStr(r("来源字段"))).ToArray())
         Assert.Equal({"手机", Nothing, "备注"}, t.Rows.Select(Function(r) CStr(r("接收字段"))).ToArray())
         Assert.Contains("|手机|", t.Cols("接收字段").ComboList)
         Assert.DoesNotContain("|节点编号|", t.Cols("接收字段").ComboList)
