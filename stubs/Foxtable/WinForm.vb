@@ -516,7 +516,14 @@ Namespace Foxtable.WinForm
                 Return If(_empty, Nothing, CObj(Picker.Value.Date))
             End Get
             Set(value As Object)
-                ShowValue(value)
+                If value Is Nothing OrElse TypeOf value Is DBNull OrElse (TypeOf value Is Date AndAlso CDate(value) = Date.MinValue) Then
+                    ShowValue(value)
+                Else
+                    ' A date set by code raises ValueChanged, as the WinForms picker does, when it differs.
+                    _empty = False
+                    Picker.CustomFormat = "yyyy-MM-dd"
+                    Picker.Value = CDate(value)
+                End If
                 WriteValue()
             End Set
         End Property

@@ -31,6 +31,22 @@ Public Class StatisticsTests
     End Sub
 
     <Fact>
+    Sub SummaryShowsOnlyTheRowsWithinItsDates()
+        Dim older = AddLedgerRow("上月明细", 1D)
+        older("发生日期") = New Date(Today.Year, Today.Month, 1).AddDays(-1)
+        DataTables("流水账").Save()
+        AddLedgerRow("本月明细", 2D)
+        Dim f = Forms("收支汇总明细")
+        f.Open()
+        Dim notes = Function() Tables("收支汇总明细_Tbl_收入支出").Rows.Select(Function(r) CStr(r("备注"))).ToList()
+        Assert.Contains("本月明细", notes())
+        Assert.DoesNotContain("上月明细", notes())
+        f.Controls("DatePk_开始日期").Value = older("发生日期")
+        Assert.Contains("上月明细", notes())
+        f.Close()
+    End Sub
+
+    <Fact>
     Sub PdfExportWritesTheTitleAndTheRows()
         AddLedgerRow("导出测试行", 123.45D)
         Dim f = Forms("收支汇总明细")
