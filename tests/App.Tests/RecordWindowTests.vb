@@ -23,6 +23,125 @@ Public Class RecordWindowTests
         Return CLng(cmd.ExecuteScalar())
     End Function
 
+    Private Shared Function StoredCount(table As String, col As String, value As String) As Long
+        Dim cmd As New SQLCommand With {.ConnectionName = "精英商务助理数据库", .CommandText = "Select Count(*) From {" & table & "} Where [" & col & "] = '" & value & "'"}
+        Return CLng(cmd.ExecuteScalar())
+    End Function
+
+    Private Shared Function Unique(prefix As String) As String
+        Return prefix & Guid.NewGuid().ToString("N").Substring(0, 6)
+    End Function
+
+    ''' <summary>Makes the row current as a user does: in the window's list where it has one, else in its table.</summary>
+    Private Shared Sub Choose(form As String, table As String, list As String, r As Foxtable.Row)
+        If list Is Nothing Then
+            Tables(table).Position = Tables(table).FindRow(r.DataRow)
+        Else
+            Dim lv As WinForm.ListView = Ctl(form, list)
+            lv.Current = lv.Rows.First(Function(x) CType(x.Tag, Foxtable.DataRow)("_Identify") = r("_Identify"))
+        End If
+    End Sub
+
+    <Theory>
+    <InlineData("货币类型管理", "货币类型", "Txt_货币名称", Nothing)>
+    <InlineData("账户名称管理", "账户名称", "Txt_账户名称", "LstViewAccount")>
+    <InlineData("往来关系管理", "往来关系", "Txt_关系名", Nothing)>
+    <InlineData("家庭成员管理", "家庭成员", "Txt_家庭成员", Nothing)>
+    <InlineData("收入支出类型管理", "收入支出类型", "Txt_收入支出类型", "LstView_收入支出类型")>
+    Sub AddConfirmStoresTheRecordAndAddCancelStoresNothing(form As String, table As String, input As String, list As String)
+        Dim col = input.Substring(4), kept = Unique("存"), dropped = Unique("弃")
+        Forms(form).Open()
+        Try
+            For Each stepSpec In {({kept, "Btn_确定"}), ({dropped, "Btn_取消"})}
+                Ctl(form, "Btn_增加").PerformClick()
+                Ctl(form, input).Value = stepSpec(0)
+                Ctl(form, stepSpec(1)).PerformClick()
+                Assert.False(Ctl(form, input).Enabled)
+                Assert.True(Ctl(form, "Btn_增加").Visible)
+            Next
+            Assert.Equal(1L, StoredCount(table, col, kept))
+            Assert.Equal(0L, StoredCount(table, col, dropped))
+            If list IsNot Nothing Then Assert.Equal(kept, CType(Ctl(form, list), WinForm.ListView).Current(col))
+        Finally
+            Forms(form).Close()
+        End Try
+    End Sub
+
+    <Theory>
+    <InlineData("货币类型管理", "货币类型", "Txt_货币名称", Nothing)>
+    <InlineData("账户名称管理", "账户名称", "Txt_账户名称", "LstViewAccount")>
+    <InlineData("收入支出类型管理", "收入支出类型", "Txt_收入支出类型", "LstView_收入支出类型")>
+    Sub EditConfirmStoresTheChangedRecord(form As String, table As String, input As String, list As String)
+        Dim col = input.Substring(4), before = Unique("旧"), after = Unique("新")
+        Dim r = Tables(table).AddNew()
+        r(col) = before
+        DataTables(table).Save()
+        Forms(form).Open()
+        Try
+            Choose(form, table, list, r)
+            Ctl(form, "Btn_修改").PerformClick()
+            Assert.Equal(before, Ctl(form, input).Text)
+            Assert.True(Ctl(form, input).Enabled)
+            Ctl(form, input).Value = after
+            Ctl(form, "Btn_确定").PerformClick()
+            Assert.Equal(0L, StoredCount(table, col, before))
+            Assert.Equal(1L, StoredCount(table, col, after))
+            If list IsNot Nothing Then Assert.Equal(after, CType(Ctl(form, list), WinForm.ListView).Current(col))
+        Finally
+            Forms(form).Close()
+        End Try
+    End Sub
+
+    <Theory>
+    <InlineData("家庭成员管理", "家庭成员", "家庭成员", Nothing)>
+    <InlineData("收入支出类型管理", "收入支出类型", "收入支出类型", "LstView_收入支出类型")>
+    Sub DeleteAsksAndDeletesTheStoredRecord(form As String, table As String, col As String, list As String)
+        Dim name = Unique("删")
+        Dim r = Tables(table).AddNew()
+        r(col) = name
+        DataTables(table).Save()
+        Forms(form).Open()
+        Try
+            Choose(form, table, list, r)
+            DialogAnswers.Answer("Yes")
+            Ctl(form, "Btn_删除").PerformClick()
+            Assert.Equal(0L, StoredCount(table, col, name))
+            If list IsNot Nothing Then Assert.DoesNotContain(CType(Ctl(form, list), WinForm.ListView).Rows, Function(x) x(col) = name)
+        Finally
+            Forms(form).Close()
+        End Try
+    End Sub
+
+    <Fact>
+    Sub CompanyConfirmStoresTheNewCompanyAndCloses()
+        Dim name = Unique("公司")
+        Forms("公司信息管理").Open()
+        Ctl("公司信息管理", "Btn_增加").PerformClick()
+        Tables("公司信息").Current("单位名") = name
+        Ctl("公司信息管理", "Btn_确定").PerformClick()
+        Assert.False(Forms("公司信息管理").Opened)
+        Assert.Equal(1L, StoredCount("公司信息", "单位名", name))
+    End Sub
+
+    <Fact>
+    Sub LedgerAndTransferEntriesOpenOnANewRowThatConfirmStores()
+        Dim from = Unique("转出"), target = Unique("转入")
+        Forms("流水账录入").Open()
+        Assert.Equal(Date.Today, CDate(Tables("流水账").Current("发生日期")))
+        Ctl("流水账录入", "Comb_账户名称").Value = from
+        Ctl("流水账录入", "Txt_收入").Value = "12"
+        Ctl("流水账录入", "Btn_确定").PerformClick()
+        Assert.False(Forms("流水账录入").Opened)
+        Assert.Equal(1L, LedgerCount("[账户名称] = '" & from & "' And [收入] = 12"))
+        Forms("转账录入").Open()
+        Ctl("转账录入", "Comb_账户名称").Value = from
+        Ctl("转账录入", "Comb_转入账户").Value = target
+        Ctl("转账录入", "Txt_支出").Value = "5"
+        Ctl("转账录入", "Btn_确定").PerformClick()
+        Assert.False(Forms("转账录入").Opened)
+        Assert.Equal(1L, LedgerCount("[账户名称] = '" & from & "' And [收支基本类型] = '" & target & "' And [流水账类型] = 4 And [支出] = 5"))
+    End Sub
+
     <Fact>
     Sub CurrencyAddWritesTheNewRowAndCancelRejectsIt()
         Forms("系统导航窗口").Controls("Btn_货币类型").PerformClick()
@@ -162,8 +281,7 @@ Public Class RecordWindowTests
         Dim t = Tables("流水账")
         Dim count = t.Rows.Count
         Forms("流水账录入").Open()
-        t.AllowEdit = True
-        t.AddNew()
+        Assert.Equal(count + 1, t.Rows.Count)
         Ctl("流水账录入", "Comb_收入支出类型").Value = "工资"
         Assert.Equal("工资", t.Current("收入支出类型"))
         Ctl("流水账录入", "Comb_收支基本类型").Value = "收入"
