@@ -204,4 +204,38 @@ Public Class ContactTests
         box.Text = ""
         Assert.Equal(0, DataTables("通讯录搜索_搜索结果表").DataRows.Count)
     End Sub
+
+    <Fact>
+    Sub SavingStoresTheEditedContactAndCancelRejectsIt()
+        Dim folder = AddNode(1, "保存组", "0", 0)
+        Dim contact = AddNode(folder, "保存联系人", "1", 0)
+        Dim f = ContactWindow()
+        Dim t = Tables("通讯录")
+        t.Position = t.FindRow(DataTables("通讯录").Find("[节点编号] = " & contact))
+        f.Controls("Txt_QQ号码").Value = "10001"
+        f.Controls("Btn_个人信息保存").PerformClick()
+        Assert.Equal("10001", Stored("Select [QQ号码] From {通讯录} Where [节点编号] = " & contact))
+        Assert.False(f.Controls("Btn_保存").Enabled)
+        Assert.False(f.Controls("Btn_其他信息取消").Enabled)
+
+        f.Controls("Txt_QQ号码").Value = "20002"
+        Assert.True(f.Controls("Btn_公司信息取消").Enabled)
+        f.Controls("Btn_公司信息取消").PerformClick()
+        Assert.Equal("10001", t.Current("QQ号码"))
+        Assert.Equal("10001", f.Controls("Txt_QQ号码").Value)
+        Assert.Equal("10001", Stored("Select [QQ号码] From {通讯录} Where [节点编号] = " & contact))
+        Assert.False(f.Controls("Btn_取消").Enabled)
+        Assert.False(f.Controls("Btn_个人信息保存").Enabled)
+    End Sub
+
+    <Fact>
+    Sub ASecondLevelFolderShowsItsChildren()
+        Dim outer = AddNode(1, "第一层组", "0", 0)
+        Dim inner = AddNode(outer, "第二层组", "0", 0)
+        Dim contact = AddNode(inner, "第三层联系人", "1", 0)
+        ReopenNavigation()
+        Dim innerNode = Tree().AllNodes.First(Function(n) n.Name = CStr(inner))
+        Assert.Equal({CStr(contact)}, innerNode.Nodes.Select(Function(n) n.Name).ToArray())
+        Assert.Equal("第三层联系人", innerNode.Nodes(0).Text)
+    End Sub
 End Class

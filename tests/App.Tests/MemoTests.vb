@@ -38,6 +38,11 @@ Public Class MemoTests
         Return Forms("备忘录管理").Controls("SplitWinMemo").Panel1.BaseControl.Controls("MemoListText")
     End Function
 
+    Private Shared Function Stored(sql As String) As Object
+        Dim cmd As New SQLCommand With {.ConnectionName = "精英商务助理数据库", .CommandText = sql}
+        Return cmd.ExecuteScalar()
+    End Function
+
     Private Shared Sub MoveTo(row As Foxtable.DataRow)
         Tables("备忘录").Position = Tables("备忘录").FindRow(row)
     End Sub
@@ -188,5 +193,123 @@ Public Class MemoTests
         Assert.Equal(0, combo.SelectedIndex)
         Assert.Equal("〓", Tables("备忘录搜索_搜索结果表").Cols("节点类型").Caption)
         Forms("备忘录搜索").Close()
+    End Sub
+
+    <Fact>
+    Sub AWrittenMemoIsBackAfterTheProjectIsOpenedAgain()
+        Dim f = Forms("备忘录管理")
+        f.Open()
+        MoveTo(AddMemo(170, 0, "保存的备忘录", "1", 17))
+        f.Controls("备忘录页面").SelectedIndex = 1
+        f.BaseForm.Activate()
+        Editor("MemoText").Focus()
+        Editor("MemoText").Text = "written memo"
+        f.Controls("备忘录保存").PerformClick()
+        Assert.False(f.Controls("保存").Enabled)
+        Assert.Equal("written memo", Stored("Select [备忘录文本内容] From {备忘录} Where [节点编号] = 170"))
+
+        Editor("MemoText").Text = "discarded text"
+        Assert.True(f.Controls("附件信息取消").Enabled)
+        f.Controls("附件信息取消").PerformClick()
+        Assert.Equal("written memo", Editor("MemoText").Text.Trim())
+        Assert.Equal("written memo", Tables("备忘录").Current("备忘录文本内容"))
+        Assert.False(DataTables("备忘录").HasChanges)
+        Assert.False(f.Controls("取消").Enabled)
+
+        ' Opened again: the rows come from the database file, and the window shows the stored memo.
+        f.Close()
+        DataTables("备忘录").Load(True)
+        f.Open()
+        MoveTo(DataTables("备忘录").Find("[节点编号] = 170"))
+        Assert.Equal("written memo", Editor("MemoText").Text.Trim())
+        Assert.Equal("written memo", Editor("MemoListText").Text.Trim())
+    End Sub
+
+    ''' <summary>Selects a node and right-clicks the tree, as the user opens the menu; the item is then clicked.</summary>
+    Private Shared Sub MenuClick(id As Integer, item As String)
+        Dim strip As ToolStripDropDown = GetType(RibbonMenu.ContextMenu).GetField("Strip", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(ContextMenus("备忘录目录树菜单"))
+        Functions.Execute("递归查找备忘录父节点", id)
+        Functions.Execute("展开备忘录节点")
+        TestProject.Raise(MemoTree.BaseControl, "OnMouseUp", New MouseEventArgs(MouseButtons.Right, 1, 5, 5, 0))
+        strip.Items(item).PerformClick()
+        strip.Close()
+    End Sub
+
+    Private Shared Function ChildrenStored(parent As Integer) As String
+        Dim cmd As New SQLCommand With {.ConnectionName = "精英商务助理数据库",
+            .CommandText = "Select [节点编号], [节点名称], [节点类型], [节点索引] From {备忘录} Where [父节点编号] = " & parent & " Order By [节点索引]"}
+        Return String.Join(";", cmd.ExecuteReader().DataRows.Select(Function(r) r("节点名称") & "," & r("节点类型") & "," & r("节点索引")))
+    End Function
+
+    <Fact>
+    Sub TreeMenuAddsRenamesAndMovesNodes()
+        AddMemo(180, 0, "菜单操作", "0", 18)
+        ReloadTree()
+        MenuClick(180, "新增文件夹")
+        Dim folderId = CInt(MemoTree.SelectedNode.Name)
+        MenuClick(180, "新增备忘录")
+        Dim memoId = CInt(MemoTree.SelectedNode.Name)
+        Assert.Equal("新建文件夹,0,0;新建备忘录,1,1", ChildrenStored(180))
+        Assert.Equal({"新建文件夹", "新建备忘录"}, MemoTree.SelectedNode.ParentNode.Nodes.Select(Function(n) n.Text).ToArray())
+
+        MenuClick(memoId, "重命名")
+        Dim tv As TreeView = MemoTree.BaseControl
+        Assert.True(tv.SelectedNode.IsEditing)
+        tv.Controls.OfType(Of TextBox).First().Text = "改名的备忘录"
+        tv.SelectedNode.EndEdit(False)
+        Assert.Equal("改名的备忘录", Stored("Select [节点名称] From {备忘录} Where [节点编号] = " & memoId))
+        Assert.Equal("改名的备忘录", tv.SelectedNode.Text)
+
+        MenuClick(memoId, "上移")
+        Assert.Equal("改名的备忘录,1,0;新建文件夹,0,1", ChildrenStored(180))
+        Assert.Equal(CStr(memoId), MemoTree.SelectedNode.ParentNode.Nodes(0).Name)
+        MenuClick(memoId, "下移")
+        Assert.Equal("新建文件夹,0,0;改名的备忘录,1,1", ChildrenStored(180))
+        Assert.Equal(folderId, CInt(MemoTree.Nodes(0).Nodes.First(Function(n) n.Name = "180").Nodes(0).Name))
+    End Sub
+
+    <Fact>
+    Sub TreeMenuDeletesAMemoAndAFolderWithAllBelow()
+        AddMemo(190, 0, "删除操作", "0", 19)
+        AddMemo(191, 190, "删除的备忘录", "1", 0)
+        AddMemo(192, 190, "子文件夹", "0", 1)
+        AddMemo(193, 192, "深处的备忘录", "1", 0)
+        ReloadTree()
+        DialogAnswers.Answer("Yes")
+        MenuClick(191, "删除备忘录")
+        Assert.Equal(0L, Stored("Select Count(*) From {备忘录} Where [节点编号] = 191"))
+        Assert.Equal({"192"}, MemoTree.Nodes(0).Nodes.First(Function(n) n.Name = "190").Nodes.Select(Function(n) n.Name).ToArray())
+
+        DialogAnswers.Answer("No")
+        MenuClick(190, "删除文件夹")
+        Assert.Equal(3L, Stored("Select Count(*) From {备忘录} Where [节点编号] In (190, 192, 193)"))
+        DialogAnswers.Answer("Yes")
+        MenuClick(190, "删除文件夹")
+        Assert.Equal(0L, Stored("Select Count(*) From {备忘录} Where [节点编号] In (190, 192, 193)"))
+        Assert.DoesNotContain(MemoTree.Nodes(0).Nodes, Function(n) n.Name = "190")
+    End Sub
+
+    <Fact>
+    Sub SearchFindsOneOfTwoMemosByTheChosenField()
+        AddMemo(200, 0, "购物清单", "1", 20)("备忘录文本内容") = "牛奶和面包"
+        AddMemo(201, 0, "会议记录", "1", 21)("备忘录文本内容") = "项目进度"
+        DataTables("备忘录").Save()
+        Forms("备忘录搜索").Open()
+        Try
+            Dim result = DataTables("备忘录搜索_搜索结果表")
+            Assert.Equal(0, result.DataRows.Count)
+            Dim box = Forms("备忘录搜索").Controls("搜索内容文本框")
+            box.Text = "进度"
+            Assert.Equal({"会议记录"}, result.DataRows.Select(Function(r) CStr(r("节点名称"))).ToArray())
+            Forms("备忘录搜索").Controls("搜索字段组合框").Text = "标题"
+            box.Text = "牛奶"
+            Assert.Equal(0, result.DataRows.Count)
+            box.Text = "购物"
+            Assert.Equal({"购物清单"}, result.DataRows.Select(Function(r) CStr(r("节点名称"))).ToArray())
+            box.Text = ""
+            Assert.Equal(0, result.DataRows.Count)
+        Finally
+            Forms("备忘录搜索").Close()
+        End Try
     End Sub
 End Class
