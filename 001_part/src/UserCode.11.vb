@@ -41,15 +41,20 @@ Partial Public Module UserCode
 
 #Region "备忘录管理"
     '************备忘录管理:保存******************
-    ' 功能：编辑框的RTF经临时文件MemoSaveFileName存入备忘录内容,保存备忘录表,按钮恢复不可用
+    ' 功能：编辑框的RTF经临时文件MemoSaveFileName存入备忘录内容,另一个编辑框也载入它,保存备忘录表,按钮恢复不可用
     '**************************
     Public Sub 备忘录管理保存(ByVal e As Foxtable.ControlEventArgs)
         Dim Cur As Row = Tables("备忘录").Current
         If Cur IsNot Nothing AndAlso Cur("节点类型") = "1" Then
             Dim dr As DataRow = Cur.DataRow
+            Dim Edits As System.Windows.Forms.RichTextBox() = 备忘录编辑框(e.Form)
+            ' The record holds the text of the editor typed in, which may be the one on another page.
+            If Edits(0).Text <> CStr(Cur("备忘录文本内容")) AndAlso Edits(1).Text = CStr(Cur("备忘录文本内容")) Then Array.Reverse(Edits)
             '保存，为该行创建数据库中的行，SQLInsertFile才能写入
             dr.Save()
-            当前备忘录编辑框(e.Form).SaveFile(Vars("MemoSaveFileName"))
+            ' The stream type is named: Mono's SaveFile(path) writes plain text to a path not ending in .rtf.
+            Edits(0).SaveFile(Vars("MemoSaveFileName"), System.Windows.Forms.RichTextBoxStreamType.RichText)
+            Edits(1).LoadFile(Vars("MemoSaveFileName"))
             dr.SQLInsertFile("备忘录内容", Vars("MemoSaveFileName"))
             FileSys.WriteAllText(Vars("MemoSaveFileName"), "", False)
         End If
@@ -80,13 +85,13 @@ Partial Public Module UserCode
         e.Form.Controls("按钮不可用").PerformClick()
     End Sub
 
-    ''' <summary>The editor the selected page shows, as HandleMemoText_Changed chooses it.</summary>
-    Private Function 当前备忘录编辑框(ByVal Frm As Foxtable.WinForm.Form) As System.Windows.Forms.RichTextBox
+    ''' <summary>The two editors, first the one the selected page shows (as HandleMemoText_Changed chooses it).</summary>
+    Private Function 备忘录编辑框(ByVal Frm As Foxtable.WinForm.Form) As System.Windows.Forms.RichTextBox()
         Dim TabControlMemo As Foxtable.WinForm.TabControl = Frm.Controls("备忘录页面")
-        If TabControlMemo.SelectedIndex = 0 Then
-            Return Frm.Controls("SplitWinMemo").Panel1.BaseControl.Controls("MemoListText")
-        End If
-        Return Frm.Controls("PanelMemo").BaseControl.Controls("MemoText")
+        Dim MemoList As System.Windows.Forms.RichTextBox = Frm.Controls("SplitWinMemo").Panel1.BaseControl.Controls("MemoListText")
+        Dim RichEdit As System.Windows.Forms.RichTextBox = Frm.Controls("PanelMemo").BaseControl.Controls("MemoText")
+        If TabControlMemo.SelectedIndex = 0 Then Return New System.Windows.Forms.RichTextBox() {MemoList, RichEdit}
+        Return New System.Windows.Forms.RichTextBox() {RichEdit, MemoList}
     End Function
 #End Region
 

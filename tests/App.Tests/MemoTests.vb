@@ -204,10 +204,16 @@ Public Class MemoTests
         f.BaseForm.Activate()
         Editor("MemoText").Focus()
         Editor("MemoText").Text = "written memo"
-        f.Controls("备忘录保存").PerformClick()
+        ' Saved from the list page, whose editor was not typed in.
+        f.Controls("备忘录页面").SelectedIndex = 0
+        f.Controls("保存").PerformClick()
         Assert.False(f.Controls("保存").Enabled)
+        Assert.Equal("written memo", Editor("MemoListText").Text.Trim())
         Assert.Equal("written memo", Stored("Select [备忘录文本内容] From {备忘录} Where [节点编号] = 170"))
+        Assert.StartsWith("{\rtf", Text.Encoding.ASCII.GetString(Stored("Select [备忘录内容] From {备忘录} Where [节点编号] = 170")))
 
+        f.Controls("备忘录页面").SelectedIndex = 1
+        Editor("MemoText").Focus()
         Editor("MemoText").Text = "discarded text"
         Assert.True(f.Controls("附件信息取消").Enabled)
         f.Controls("附件信息取消").PerformClick()
@@ -215,6 +221,7 @@ Public Class MemoTests
         Assert.Equal("written memo", Tables("备忘录").Current("备忘录文本内容"))
         Assert.False(DataTables("备忘录").HasChanges)
         Assert.False(f.Controls("取消").Enabled)
+        f.Controls("备忘录页面").SelectedIndex = 0
 
         ' Opened again: the rows come from the database file, and the window shows the stored memo.
         f.Close()
