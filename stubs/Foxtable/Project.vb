@@ -86,6 +86,7 @@ Namespace Foxtable
                     If x.@h IsNot Nothing Then b.Height = CInt(x.@h)
                     b.Dock = CType([Enum].Parse(GetType(DockStyle), x.@dock), DockStyle)
                 Else
+                    b.Dock = DockStyle.None
                     b.SetBounds(CInt(If(x.@x, "0")), CInt(If(x.@y, "0")), CInt(If(x.@w, "100")), CInt(If(x.@h, "24")))
                 End If
                 If x.@visible = "False" Then b.Visible = False
@@ -110,6 +111,10 @@ Namespace Foxtable
                 HookEvents(c, x)
                 form.Register(c)
                 parent.Controls.Add(b)
+                b.BringToFront()
+            Next
+            ' WinForms docks in reverse z-order: a filling control goes in front, so it takes only what its docked siblings leave.
+            For Each b In parent.Controls.Cast(Of SWF.Control)().Where(Function(c) c.Dock = DockStyle.Fill).ToList()
                 b.BringToFront()
             Next
         End Sub
