@@ -13,6 +13,15 @@ Namespace C1.Win.C1FlexGrid
                 DefaultCellStyle.BackColor = value
             End Set
         End Property
+
+        ''' <summary>Mono keeps the scroll position of a grid that was narrow once and has grown wide enough to hide its
+        ''' horizontal scroll bar, so the first columns stay out of sight: with the bar hidden the grid shows its first column.</summary>
+        Protected Overrides Sub OnLayout(e As System.Windows.Forms.LayoutEventArgs)
+            MyBase.OnLayout(e)
+            If HorizontalScrollBar.Visible OrElse HorizontalScrollBar.Value = 0 Then Return
+            HorizontalScrollBar.Value = 0
+            HorizontalScrollingOffset = 0
+        End Sub
     End Class
 
     Public Class CellStyleCollection

@@ -83,7 +83,8 @@ Namespace Foxtable
         Public WriteOnly Property DataSource As DataTable
             Set(value As DataTable)
                 Bind(value)
-                If _grid IsNot Nothing Then _grid.DataSource = Source
+                ' Mono's grid makes no columns for the new list of the same BindingSource: bind it anew.
+                If _grid IsNot Nothing Then _grid.DataSource = Nothing : _grid.DataSource = Source
             End Set
         End Property
 
@@ -185,6 +186,7 @@ Namespace Foxtable
             Dim i = c.Index
             _grid.Columns.RemoveAt(i)
             _grid.Columns.Insert(i, combo)
+            ApplyExtendLastCol()
         End Sub
 
         ''' <summary>Adds a row, makes it current and returns it.</summary>
@@ -236,14 +238,18 @@ Namespace Foxtable
             For Each c As DataGridViewColumn In _grid.Columns
                 c.Visible = False
             Next
-            Dim order = 0
+            Dim shown As New List(Of DataGridViewColumn)
             For i = 0 To _visibleSpec.Length - 2 Step 2
                 Dim c = _grid.Columns(_visibleSpec(i))
                 If c Is Nothing Then Continue For
                 c.Visible = True
-                c.DisplayIndex = order
                 c.Width = CInt(Val(_visibleSpec(i + 1)))
-                order += 1
+                shown.Add(c)
+            Next
+            ' Mono renumbers the columns by DisplayIndex after each change, equal ones in no set order: so each column
+            ' in turn goes past the last one, the shown ones first and in the given order.
+            For Each c In shown.Concat(_grid.Columns.Cast(Of DataGridViewColumn)().Except(shown)).ToList()
+                c.DisplayIndex = _grid.Columns.Count
             Next
         End Sub
 
