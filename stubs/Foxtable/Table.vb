@@ -101,7 +101,12 @@ Namespace Foxtable
                                                         Dim e As New RowColEventArgs(Me)
                                                         Host.RaiseTableEvent(_dataTable.Name, "PrepareEdit", e)
                                                         a.Cancel = e.Cancel
+                                                        ' Mono writes the cell straight into the row: a row that so leaves the view's filter goes while the
+                                                        ' grid still edits, and the grid writes the value again into each row that moves up. The row's edit
+                                                        ' stays open until the grid has left the cell.
+                                                        If Not a.Cancel Then TryCast(_grid.Rows(a.RowIndex).DataBoundItem, DataRowView)?.BeginEdit()
                                                     End Sub
+                    AddHandler _grid.CellEndEdit, Sub(s, a) TryCast(_grid.Rows(a.RowIndex).DataBoundItem, DataRowView)?.EndEdit()
                     AddHandler _grid.CellClick, Sub() Host.RaiseTableEvent(_dataTable.Name, "Click", New CellClickEventArgs(Me))
                     AddHandler _grid.CellDoubleClick, Sub() Host.RaiseTableEvent(_dataTable.Name, "DoubleClick", New CellClickEventArgs(Me))
                     AddHandler _grid.KeyUp, Sub(s, a) Host.RaiseTableEvent(_dataTable.Name, "KeyUp", New KeyEventArgs(a, Me))
