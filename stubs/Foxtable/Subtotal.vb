@@ -113,10 +113,13 @@ Namespace Foxtable
             Dim cols = _grid.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible).OrderBy(Function(c) c.DisplayIndex).ToList()
             Dim first = cols.FindIndex(Function(c) TypeOf row(c.DataPropertyName) Is String)
             If first < 0 Then Return
-            Dim bounds = _grid.GetCellDisplayRectangle(cols(first).Index, e.RowIndex, False)
-            For Each c In cols.Skip(first + 1).TakeWhile(Function(x) IsDBNull(row(x.DataPropertyName)))
-                bounds = Drawing.Rectangle.Union(bounds, _grid.GetCellDisplayRectangle(c.Index, e.RowIndex, False))
+            Dim bounds = Drawing.Rectangle.Empty
+            For Each c In cols.Skip(first).TakeWhile(Function(x) x Is cols(first) OrElse IsDBNull(row(x.DataPropertyName)))
+                ' A cell scrolled out of sight has an empty rectangle at the grid's right edge: it spans nothing.
+                Dim cell = _grid.GetCellDisplayRectangle(c.Index, e.RowIndex, False)
+                If cell.Width > 0 Then bounds = If(bounds.IsEmpty, cell, Drawing.Rectangle.Union(bounds, cell))
             Next
+            If bounds.IsEmpty Then Return
             Using back As New Drawing.SolidBrush(System.Drawing.Color.LightYellow)
                 e.Graphics.FillRectangle(back, Drawing.Rectangle.Inflate(bounds, -1, -1))
             End Using
