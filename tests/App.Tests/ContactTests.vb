@@ -198,10 +198,19 @@ Public Class ContactTests
         AddNode(1, "欧阳娜娜", "1", 0)
         Forms("通讯录搜索").Open()
         Dim box As WinForm.TextBox = Forms("通讯录搜索").Controls("Txt_姓名拼音筛选")
+        Assert.True(TestProject.Reachable(box.BaseControl))
         box.Text = "oynn"
         Assert.Equal(1, DataTables("通讯录搜索_搜索结果表").DataRows.Count)
         Assert.Equal("欧阳娜娜", Tables("通讯录搜索_搜索结果表").Rows(0)("节点名称"))
         box.Text = ""
         Assert.Equal(0, DataTables("通讯录搜索_搜索结果表").DataRows.Count)
+    End Sub
+
+    <Fact>
+    Sub TheContactGridShowsTheConfiguredColumnsInOrder()
+        Dim shown = DataTables("表列宽设置").Base.Select("[表名称] = '通讯录' And [显隐] = True", "[_SortKey]").Select(Function(r) CStr(r("列名")))
+        Dim t As Foxtable.Table = ContactWindow().Controls("Tbl_通讯录表").Table
+        Dim cols = t.Grid.Columns.Cast(Of SWF.DataGridViewColumn).Where(Function(c) c.Visible).OrderBy(Function(c) c.DisplayIndex)
+        Assert.Equal({"节点类型"}.Concat(shown).ToArray(), cols.Select(Function(c) c.DataPropertyName).ToArray())
     End Sub
 End Class

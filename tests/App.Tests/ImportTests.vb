@@ -28,6 +28,7 @@ Public Class ImportTests
     End Function
 
     Private Sub ChooseFile(file As String)
+        Assert.True(TestProject.Reachable(_form.Controls("Btn_选择文件").BaseControl))
         DialogAnswers.Answer("Open|" & file)
         _form.Controls("Btn_选择文件").PerformClick()
         Assert.Equal(file, _form.Controls("Txt_导入文件").Value)
@@ -48,6 +49,9 @@ Public Class ImportTests
         Dim t As Foxtable.Table = _form.Controls("TblImport").Table
         Assert.Equal({"手机", "外号", "备注"}, t.Rows.Select(Function(r) CStr(r("来源字段"))).ToArray())
         Assert.Equal({"手机", Nothing, "备注"}, t.Rows.Select(Function(r) CStr(r("接收字段"))).ToArray())
+        Assert.Equal({"来源字段", "接收字段"}, t.Grid.Columns.Cast(Of System.Windows.Forms.DataGridViewColumn).Select(Function(c) c.HeaderText).ToArray())
+        Assert.IsType(Of System.Windows.Forms.DataGridViewComboBoxColumn)(t.Grid.Columns("接收字段"))
+        Assert.Equal(3, t.Grid.Rows.Count)
         Assert.Contains("|手机|", t.Cols("接收字段").ComboList)
         Assert.DoesNotContain("|节点编号|", t.Cols("接收字段").ComboList)
         _form.Controls("Btn_增加").PerformClick()

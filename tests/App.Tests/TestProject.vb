@@ -22,6 +22,12 @@ Public Module TestProject
         c.GetType().GetMethod(onMethod, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, New Object() {e})
     End Sub
 
+    ''' <summary>Whether a click on the middle of a control reaches it: it lies inside its container and no sibling lies over it.</summary>
+    Public Function Reachable(c As System.Windows.Forms.Control) As Boolean
+        Dim p As New Drawing.Point(c.Left + c.Width \ 2, c.Top + c.Height \ 2)
+        Return c.Parent.ClientRectangle.Contains(p) AndAlso c.Parent.GetChildAtPoint(p) Is c
+    End Function
+
     Private Sub CopyFolder(source As String, target As String)
         IO.Directory.CreateDirectory(target)
         For Each f In IO.Directory.GetFiles(source)
