@@ -14,6 +14,13 @@ Namespace C1.Win.C1FlexGrid
             End Set
         End Property
 
+        ''' <summary>Mono places a scroll bar only while laying out, and shows one later while painting: a bar shown so
+        ''' stays where it was last placed, over the cells, until the grid is laid out again.</summary>
+        Sub New()
+            AddHandler HorizontalScrollBar.VisibleChanged, Sub() PerformLayout()
+            AddHandler VerticalScrollBar.VisibleChanged, Sub() PerformLayout()
+        End Sub
+
         ''' <summary>Mono keeps the scroll position of a grid that was narrow once and has grown wide enough to hide its
         ''' horizontal scroll bar, so the first columns stay out of sight: with the bar hidden the grid shows its first column.</summary>
         Protected Overrides Sub OnLayout(e As System.Windows.Forms.LayoutEventArgs)
