@@ -26,8 +26,15 @@ Namespace Foxtable
         <STAThread>
         Public Shared Sub Main(args As String())
             Application.EnableVisualStyles()
+            ' An exception in a project handler shows its message and the program goes on.
+            Application.SetUnhandledExceptionMode(UnhandledExceptionMode.CatchException)
+            AddHandler Application.ThreadException, Sub(s, e) MessageBox.Show(e.Exception.Message, "错误", MessageBoxButtons.OK, MessageBoxIcon.Error)
             Open(If(args.Length > 0, args(0), "project"))
             Application.Run(MainForm)
+            ' The project's tray icons go with the program here: left to Mono's finalizer thread, one keeps the process alive.
+            For Each f In Parts.Select(Function(a) a.GetType("UserCode")).Where(Function(t) t IsNot Nothing).SelectMany(Function(t) t.GetFields()).Where(Function(x) x.IsStatic AndAlso x.FieldType Is GetType(NotifyIcon))
+                DirectCast(f.GetValue(Nothing), NotifyIcon)?.Dispose()
+            Next
         End Sub
 
         Public Shared ReadOnly Property ProjectDataFile As String
@@ -118,7 +125,13 @@ Namespace Foxtable
         ''' <summary>Raises the handler the form definition binds to a control's event.</summary>
         Friend Shared Sub RaiseControlEvent(c As WinForm.Control, eventName As String, args As Object)
             Dim handler = c.Definition?.Attribute(eventName)?.Value
-            If handler IsNot Nothing Then RaiseHandler(handler, args)
+            If handler Is Nothing OrElse (TypeOf c Is WinForm.ComboBox AndAlso DirectCast(c, WinForm.ComboBox).Reopening) Then Return
+            ' While its list is open Mono's ComboBox is inside its selection: a handler that replaces the list runs after it.
+            If TypeOf c.BaseControl Is ComboBox AndAlso DirectCast(c.BaseControl, ComboBox).DroppedDown Then
+                c.BaseControl.BeginInvoke(Sub() RaiseHandler(handler, args))
+            Else
+                RaiseHandler(handler, args)
+            End If
         End Sub
 
         Friend Shared Sub RaiseFormEvent(def As XElement, eventName As String, args As Object)
@@ -159,11 +172,7 @@ Namespace Foxtable
         End Sub
 
         Friend Shared Sub ShowHelp(relativePath As String)
-            Dim browser As New WebBrowser With {.Dock = DockStyle.Fill}
-            Dim f As New System.Windows.Forms.Form With {.Text = relativePath, .Width = 700, .Height = 500}
-            f.Controls.Add(browser)
-            browser.Navigate(ProjectPath & relativePath.Replace("\", System.IO.Path.DirectorySeparatorChar))
-            f.Show()
+            Shell(ProjectPath & relativePath.Replace("\", System.IO.Path.DirectorySeparatorChar))
         End Sub
     End Class
 End Namespace

@@ -426,9 +426,26 @@ Namespace Foxtable.WinForm
 
     Partial Public Class ComboBox
         Inherits Control
+        Friend Reopening As Boolean
         Sub New(form As Form, name As String, base As SWF.ComboBox)
             MyBase.New(form, name, base)
             AddHandler base.TextChanged, Sub() WriteValue()
+            ' Mono's list rows are as high as the font's Latin lines: Chinese text in a larger font is not drawn in them.
+            AddHandler base.FontChanged, Sub() base.ItemHeight = TextRenderer.MeasureText("中", base.Font).Height
+            AddHandler base.DropDown, Sub()
+                                          Dim clicked = SWF.Control.MouseButtons <> MouseButtons.None
+                                          If Not Reopening AndAlso Definition?.@DropDownOpening IsNot Nothing Then base.BeginInvoke(Sub() Reopen(clicked))
+                                      End Sub
+        End Sub
+
+        ''' <summary>Mono sizes the list before the DropDown handler fills it, and opens none on a click while it is empty:
+        ''' the list opens again with the handler's items.</summary>
+        Private Sub Reopen(clicked As Boolean)
+            If Box.Items.Count = 0 OrElse Not (Box.DroppedDown OrElse clicked) Then Return
+            Reopening = True
+            Box.DroppedDown = False
+            Box.DroppedDown = True
+            Reopening = False
         End Sub
 
         Private ReadOnly Property Box As SWF.ComboBox
