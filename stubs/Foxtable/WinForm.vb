@@ -553,6 +553,7 @@ Namespace Foxtable.WinForm
                 Picker.Value = CDate(v)
                 Picker.CustomFormat = "yyyy-MM-dd"
             End If
+            Picker.Invalidate() ' Mono does not redraw a picker whose format alone changed
             Refreshing = was
         End Sub
     End Class
