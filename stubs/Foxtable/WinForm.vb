@@ -83,6 +83,8 @@ Namespace Foxtable.WinForm
             _base = New SWF.Form With {.Text = If(_def.@text, Name), .StartPosition = FormStartPosition.CenterScreen,
                 .Width = CInt(If(_def.@width, "800")), .Height = CInt(If(_def.@height, "600")), .KeyPreview = True}
             Host.Project.BuildChildren(Me, _def, _base)
+            ' On Mono an open form made TopLevel = False is hidden: put into another control, it shows there.
+            AddHandler _base.ParentChanged, Sub(s, a) If _opened AndAlso DirectCast(s, SWF.Form).Parent IsNot Nothing Then DirectCast(s, SWF.Form).Show()
             AddHandler _base.FormClosing, Sub(s, a) Host.RaiseFormEvent(_def, "BeforeClose", New FormEventArgs(Me))
             AddHandler _base.FormClosed, Sub()
                                              _opened = False
