@@ -33,17 +33,25 @@ Public Class ImportTests
         Assert.Equal(file, _form.Controls("Txt_导入文件").Value)
     End Sub
 
-    ''' <summary>Opens the sheet list as the mouse does.</summary>
-    Private Sub OpenSheetList()
-        TestProject.Raise(_form.Controls("Comb_表单").BaseControl, "OnDropDown", EventArgs.Empty)
-    End Sub
+    ''' <summary>Opens the sheet list as the keyboard does, lets the window finish what that starts and closes the list;
+    ''' returns whether the list was open.</summary>
+    Private Function OpenSheetList() As Boolean
+        Dim box As System.Windows.Forms.ComboBox = _form.Controls("Comb_表单").BaseControl
+        box.DroppedDown = True
+        System.Windows.Forms.Application.DoEvents()
+        OpenSheetList = box.DroppedDown
+        box.DroppedDown = False
+    End Function
 
     <Fact>
     Sub ChoosingASheetListsItsTitlesAndMatchesEqualNames()
         ChooseFile(Workbook(".xls", {"手机", "外号", "备注"}, {"甲", "乙"}))
-        OpenSheetList()
+        Assert.True(OpenSheetList())
         Dim combo As WinForm.ComboBox = _form.Controls("Comb_表单")
         Assert.Equal({"表1", "表2"}, combo.Items.Cast(Of Object).Select(Function(x) CStr(x)).ToArray())
+        ' Each row of the list is high enough to show its name in the window's font.
+        Dim box As System.Windows.Forms.ComboBox = combo.BaseControl
+        Assert.All(combo.Items.Cast(Of String), Sub(x) Assert.InRange(System.Windows.Forms.TextRenderer.MeasureText(x, box.Font).Height, 1, box.ItemHeight))
         combo.SelectedIndex = 0
         Dim t As Foxtable.Table = _form.Controls("TblImport").Table
         Assert.Equal({"手机", "外号", "备注"}, t.Rows.Select(Function(r) CStr(r("来源字段"))).ToArray())
@@ -77,11 +85,9 @@ Public Class ImportTests
     End Sub
 
     <Fact>
-    Sub HelpShowsTheImportPage()
+    Sub HelpHandsTheImportPageToTheDesktop()
         _form.Controls("Btn_帮助").PerformClick()
-        Dim help = System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form).Last()
-        Assert.IsType(Of System.Windows.Forms.WebBrowser)(help.Controls(0))
-        Assert.True(IO.File.Exists(ProjectPath & "通讯录使用说明/通讯录导入.htm"))
-        help.Close()
+        Assert.Equal(ProjectPath & "通讯录使用说明/通讯录导入.htm", Host.Launched(0))
+        Assert.True(IO.File.Exists(Host.Launched(0)))
     End Sub
 End Class

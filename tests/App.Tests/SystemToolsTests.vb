@@ -125,6 +125,7 @@ Public Class SystemToolsTests
         Assert.Equal("测试窗口", tab.SelectedPage.Text)
         Assert.Same(tab.TabPages("测试窗口"), Forms("测试窗口").BaseForm.Parent.Parent)
         Assert.False(Forms("测试窗口").BaseForm.TopLevel)
+        Assert.True(Forms("测试窗口").BaseForm.Visible)
     End Sub
 
     <Fact>
