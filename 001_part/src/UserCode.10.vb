@@ -222,6 +222,7 @@ Partial Public Module UserCode
 #Region "流水账录入、转账录入"
     '************流水账录入窗口载入：新增一条流水账，确定时保存，取消时放弃******************
     Public Sub 流水账录入载入(ByVal e As Foxtable.FormEventArgs)
+        e.Form.Controls("SplitWin1").SplitterDistance = 60
         Tables("流水账").AllowEdit = True
         Dim row As Foxtable.Row = Tables("流水账").AddNew()
         row("发生日期") = Date.Today

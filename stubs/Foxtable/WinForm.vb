@@ -542,6 +542,7 @@ Namespace Foxtable.WinForm
                     _empty = False
                     Picker.CustomFormat = "yyyy-MM-dd"
                     Picker.Value = CDate(value)
+                    Picker.Invalidate()
                 End If
                 WriteValue()
             End Set
