@@ -242,8 +242,8 @@ Partial Public Module UserCode
     End Sub
 
     Public Sub 转账录入确定(ByVal e As Foxtable.ControlEventArgs)
-        If Tables("流水账").DataTable.HasChanges Then Tables("流水账").DataTable.Save()
-        If Tables("账户名称").DataTable.HasChanges Then Tables("账户名称").DataTable.Save()
+        DataTables("流水账").Save()
+        DataTables("账户名称").Save()
         AW1M033beug45gjea(e)
     End Sub
 #End Region

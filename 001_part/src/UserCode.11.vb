@@ -66,19 +66,20 @@ Partial Public Module UserCode
     ' 功能：放弃修改,两个编辑框重新显示已保存的备忘录,按钮恢复不可用
     '**************************
     Public Sub 备忘录管理取消(ByVal e As Foxtable.ControlEventArgs)
-        Dim RichEdit As System.Windows.Forms.RichTextBox = e.Form.Controls("PanelMemo").BaseControl.Controls("MemoText")
-        Dim MemoList As System.Windows.Forms.RichTextBox = e.Form.Controls("SplitWinMemo").Panel1.BaseControl.Controls("MemoListText")
+        Dim Edits As System.Windows.Forms.RichTextBox() = 备忘录编辑框(e.Form)
         Dim Cur As Row
 
         DataTables("备忘录").RejectChanges()
         Cur = Tables("备忘录").Current
         If Cur IsNot Nothing AndAlso Cur("节点类型") = "1" AndAlso Cur.DataRow.SQLLoadFile("备忘录内容", Vars("MemoSaveFileName")) Then
-            RichEdit.LoadFile(Vars("MemoSaveFileName"))
-            MemoList.LoadFile(Vars("MemoSaveFileName"))
+            For Each Edit As System.Windows.Forms.RichTextBox In Edits
+                Edit.LoadFile(Vars("MemoSaveFileName"))
+            Next
             FileSys.WriteAllText(Vars("MemoSaveFileName"), "", False)
         Else
-            RichEdit.Clear()
-            MemoList.Clear()
+            For Each Edit As System.Windows.Forms.RichTextBox In Edits
+                Edit.Clear()
+            Next
         End If
         ' A focused editor writes its reloaded text back to the row (HandleMemoText_Changed); that is no change.
         DataTables("备忘录").RejectChanges()

@@ -535,15 +535,8 @@ Namespace Foxtable.WinForm
                 Return If(_empty, Nothing, CObj(Picker.Value.Date))
             End Get
             Set(value As Object)
-                If value Is Nothing OrElse TypeOf value Is DBNull OrElse (TypeOf value Is Date AndAlso CDate(value) = Date.MinValue) Then
-                    ShowValue(value)
-                Else
-                    ' A date set by code raises ValueChanged, as the WinForms picker does, when it differs.
-                    _empty = False
-                    Picker.CustomFormat = "yyyy-MM-dd"
-                    Picker.Value = CDate(value)
-                    Picker.Invalidate()
-                End If
+                ' A date set by code raises ValueChanged, as the WinForms picker does, when it differs.
+                If IsEmpty(value) Then ShowValue(value) Else Show(value)
                 WriteValue()
             End Set
         End Property
@@ -555,17 +548,20 @@ Namespace Foxtable.WinForm
         Friend Overrides Sub ShowValue(v As Object)
             Dim was = Refreshing
             Refreshing = True
-            If v Is Nothing OrElse TypeOf v Is DBNull OrElse (TypeOf v Is Date AndAlso CDate(v) = Date.MinValue) Then
-                _empty = True
-                Picker.CustomFormat = " "
-            Else
-                _empty = False
-                Picker.Value = CDate(v)
-                Picker.CustomFormat = "yyyy-MM-dd"
-            End If
-            Picker.Invalidate() ' Mono does not redraw a picker whose format alone changed
+            Show(v)
             Refreshing = was
         End Sub
+
+        Private Sub Show(v As Object)
+            _empty = IsEmpty(v)
+            Picker.CustomFormat = If(_empty, " ", "yyyy-MM-dd")
+            If Not _empty Then Picker.Value = CDate(v)
+            Picker.Invalidate() ' Mono does not redraw a picker whose format alone changed
+        End Sub
+
+        Private Shared Function IsEmpty(v As Object) As Boolean
+            Return v Is Nothing OrElse TypeOf v Is DBNull OrElse (TypeOf v Is Date AndAlso CDate(v) = Date.MinValue)
+        End Function
     End Class
 
     Partial Public Class Panel
