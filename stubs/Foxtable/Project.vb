@@ -126,7 +126,7 @@ Namespace Foxtable
                 Case "Label" : Return New WinForm.Label(form, n, New SWF.Label() With {.AutoSize = False})
                 Case "LinkLabel" : Return New WinForm.Label(form, n, New SWF.LinkLabel() With {.AutoSize = False})
                 Case "TextBox" : Return New WinForm.TextBox(form, n, New SWF.TextBox() With {.Multiline = x.@multiline = "True"})
-                Case "ComboBox" : Return New WinForm.ComboBox(form, n, New SWF.ComboBox()) With {.ComboList = x.@list}
+                Case "ComboBox" : Return New WinForm.ComboBox(form, n, New WinForm.DropDownBox()) With {.ComboList = x.@list}
                 Case "DateTimePicker" : Return New WinForm.DateTimePicker(form, n, New SWF.DateTimePicker())
                 Case "CheckBox" : Return New WinForm.CheckBox(form, n, New SWF.CheckBox())
                 Case "Panel" : Return New WinForm.Panel(form, n, New SWF.Panel())

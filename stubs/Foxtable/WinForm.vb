@@ -508,6 +508,35 @@ Namespace Foxtable.WinForm
         End Sub
     End Class
 
+    ''' <summary>The forms' drop-down box. Mono raises no TextChanged when an item is chosen whose text the box showed
+    ''' before another text, and keeps the selected index when the text leaves its item, so that choosing that item again
+    ''' changes nothing: here both go as in WinForms.</summary>
+    Friend Class DropDownBox
+        Inherits SWF.ComboBox
+        Private _raisedText As String = ""
+        Private _clearing As Boolean
+
+        Protected Overrides Sub OnTextChanged(e As EventArgs)
+            If _clearing Then Return
+            If SelectedIndex >= 0 AndAlso Text <> GetItemText(SelectedItem) Then
+                Dim kept = Text, caret = SelectionStart
+                _clearing = True
+                SelectedIndex = -1
+                Text = kept
+                _clearing = False
+                SelectionStart = caret
+            End If
+            _raisedText = Text
+            MyBase.OnTextChanged(e)
+        End Sub
+
+        Protected Overrides Sub OnSelectedIndexChanged(e As EventArgs)
+            If _clearing Then Return
+            If Text <> _raisedText Then OnTextChanged(EventArgs.Empty)
+            MyBase.OnSelectedIndexChanged(e)
+        End Sub
+    End Class
+
     Partial Public Class DateTimePicker
         Inherits Control
         Private _empty As Boolean = True

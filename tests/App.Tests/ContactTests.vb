@@ -114,20 +114,22 @@ Public Class ContactTests
     <Fact>
     Sub ChoosingAProvinceInTheOpenListKeepsItAndNarrowsTheList()
         Dim f = ContactWindow()
-        Tables("通讯录").AddNew()
         Dim combo As WinForm.ComboBox = f.Controls("Comb_家庭地址省")
         Dim box As SWF.ComboBox = combo.BaseControl
-        combo.OpenDropDown()
-        SWF.Application.DoEvents()
-        ' A click on a row of the open list selects it while the list is still open.
-        box.SelectedIndex = Array.IndexOf(combo.ComboList.Split("|"c), "江苏省")
-        SWF.Application.DoEvents()
-        box.DroppedDown = False
-        Assert.Equal("江苏省", combo.Value)
-        Assert.Equal("江苏省", combo.ComboList)
-        Assert.Equal("江苏省", Tables("通讯录").Current("家庭地址省"))
-        Tables("通讯录").Current.Delete()
-        DataTables("通讯录").Save()
+        ' The same province on a second row, after the box showed it for the first.
+        For Each i In {1, 2}
+            Tables("通讯录").AddNew()
+            combo.OpenDropDown()
+            SWF.Application.DoEvents()
+            ' A click on a row of the open list selects it while the list is still open.
+            box.SelectedIndex = Array.IndexOf(combo.ComboList.Split("|"c), "江苏省")
+            SWF.Application.DoEvents()
+            box.DroppedDown = False
+            Assert.Equal("江苏省", combo.Value)
+            Assert.Equal("江苏省", combo.ComboList)
+            Assert.Equal("江苏省", Tables("通讯录").Current("家庭地址省"))
+        Next
+        DataTables("通讯录").RejectChanges()
     End Sub
 
     <Fact>
