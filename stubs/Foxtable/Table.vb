@@ -107,6 +107,12 @@ Namespace Foxtable
                                                         If Not a.Cancel Then TryCast(_grid.Rows(a.RowIndex).DataBoundItem, DataRowView)?.BeginEdit()
                                                     End Sub
                     AddHandler _grid.CellEndEdit, Sub(s, a) TryCast(_grid.Rows(a.RowIndex).DataBoundItem, DataRowView)?.EndEdit()
+                    AddHandler _grid.MouseDown, Sub(s, a) KeepClickedRow(_grid.HitTest(a.X, a.Y))
+                    ' A combo column's list rows are as high as the font's Latin lines, as the form combos' were.
+                    AddHandler _grid.EditingControlShowing, Sub(s, a)
+                                                                Dim box = TryCast(a.Control, ComboBox)
+                                                                If box IsNot Nothing Then box.ItemHeight = TextRenderer.MeasureText("中", box.Font).Height
+                                                            End Sub
                     AddHandler _grid.CellClick, Sub() Host.RaiseTableEvent(_dataTable.Name, "Click", New CellClickEventArgs(Me))
                     AddHandler _grid.CellDoubleClick, Sub() Host.RaiseTableEvent(_dataTable.Name, "DoubleClick", New CellClickEventArgs(Me))
                     AddHandler _grid.KeyUp, Sub(s, a) Host.RaiseTableEvent(_dataTable.Name, "KeyUp", New KeyEventArgs(a, Me))
@@ -117,6 +123,20 @@ Namespace Foxtable
                 Return _grid
             End Get
         End Property
+
+        ''' <summary>A row whose edit ends on a click may so leave the view, and Mono's grid then shows another row as current
+        ''' than the one clicked: once the click is done, the row clicked is current.</summary>
+        Private Sub KeepClickedRow(hit As DataGridView.HitTestInfo)
+            If hit.RowIndex < 0 OrElse hit.ColumnIndex < 0 OrElse Not _grid.IsCurrentCellInEditMode Then Return
+            Dim edited = TryCast(_grid.Rows(_grid.CurrentCellAddress.Y).DataBoundItem, DataRowView)?.Row
+            Dim clicked = TryCast(_grid.Rows(hit.RowIndex).DataBoundItem, DataRowView)?.Row
+            _grid.BeginInvoke(Sub()
+                                  Dim i = If(clicked Is Nothing, -1, RowIndex(clicked))
+                                  If i < 0 OrElse edited Is Nothing OrElse RowIndex(edited) >= 0 Then Return
+                                  _grid.CurrentCell = Nothing
+                                  _grid.CurrentCell = _grid.Rows(i).Cells(hit.ColumnIndex)
+                              End Sub)
+        End Sub
 
         ''' <summary>Re-applies captions, formats and column widths to the grid.</summary>
         Friend Sub RefreshHeader()
@@ -271,7 +291,8 @@ Namespace Foxtable
 
         Private Sub ApplyExtendLastCol()
             If _grid Is Nothing Then Return
-            Dim last = _grid.Columns.GetLastColumn(DataGridViewElementStates.Visible, DataGridViewElementStates.None)
+            ' Mono's GetLastColumn finds none.
+            Dim last = _grid.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible).OrderBy(Function(c) c.DisplayIndex).LastOrDefault()
             For Each c As DataGridViewColumn In _grid.Columns
                 c.AutoSizeMode = If(_extendLastCol AndAlso c Is last, DataGridViewAutoSizeColumnMode.Fill, DataGridViewAutoSizeColumnMode.NotSet)
             Next

@@ -58,6 +58,8 @@ Public Class ImportTests
         Assert.Equal({"手机", "地址", "备注"}, t.Rows.Select(Function(r) CStr(r("来源字段"))).ToArray())
         Assert.Equal({"手机", Nothing, "备注"}, t.Rows.Select(Function(r) CStr(r("接收字段"))).ToArray())
         Assert.Equal({"来源字段", "接收字段"}, t.Grid.Columns.Cast(Of System.Windows.Forms.DataGridViewColumn).Select(Function(c) c.HeaderText).ToArray())
+        ' ExtendLastCol: the last column reaches the grid's right edge.
+        Assert.InRange(t.Grid.GetColumnDisplayRectangle(t.Grid.Columns("接收字段").Index, False).Right, t.Grid.DisplayRectangle.Right - 2, t.Grid.DisplayRectangle.Right)
         Assert.IsType(Of System.Windows.Forms.DataGridViewComboBoxColumn)(t.Grid.Columns("接收字段"))
         Assert.Equal(3, t.Grid.Rows.Count)
         Assert.Contains("|手机|", t.Cols("接收字段").ComboList)

@@ -105,21 +105,25 @@ Public Class SystemToolsTests
 
     <Fact>
     Sub UntickingShownMovesThatRowAloneToTheHiddenOnes()
-        AddColumnSettings("显隐测试表", "甲", "乙", "丙")
+        AddColumnSettings("显隐测试表", "甲", "乙", "丙", "丁")
         Forms("系统导航窗口").Controls("Btn_表列宽设置").PerformClick()
         Dim f = Forms("表列宽设置")
         Dim tree As TreeView = f.Controls("Trv_列宽设置目录表").BaseControl
         tree.SelectedNode = tree.Nodes(0).Nodes.Cast(Of TreeNode).First(Function(n) n.Text = "显隐测试表")
         Dim shown = Tables("表列宽设置_Tbl_显示"), hidden = Tables("表列宽设置_Tbl_隐藏")
         shown.Grid.Focus()
+        ClickCell(shown.Grid, 1, "显隐")
+        ClickCell(shown.Grid, 3, "列名")
+        Application.DoEvents()
+        ' The row clicked becomes current, though the unticked row above it has left the list.
+        Assert.Equal("丁", shown.Current("列名"))
+        Assert.Equal(2, shown.Grid.CurrentRow.Index)
         ClickCell(shown.Grid, 0, "显隐")
         ClickCell(shown.Grid, 1, "列名")
-        ClickCell(shown.Grid, 1, "显隐")
-        ClickCell(shown.Grid, 0, "列名")
-        Assert.Equal({"乙"}, shown.Rows.Select(Function(r) CStr(r("列名"))).ToArray())
-        Assert.Equal({"甲", "丙"}, hidden.Rows.Select(Function(r) CStr(r("列名"))).ToArray())
+        Assert.Equal({"丙", "丁"}, shown.Rows.Select(Function(r) CStr(r("列名"))).ToArray())
+        Assert.Equal({"甲", "乙"}, hidden.Rows.Select(Function(r) CStr(r("列名"))).ToArray())
         f.Controls("Btn_保存").PerformClick()
-        Assert.Equal("甲0,乙1,丙0", Stored("SELECT group_concat([列名] || [显隐]) FROM (SELECT * FROM [表列宽设置] WHERE [表名称] = '显隐测试表' ORDER BY [_SortKey])", "精英商务助理数据库"))
+        Assert.Equal("甲0,乙0,丙1,丁1", Stored("SELECT group_concat([列名] || [显隐]) FROM (SELECT * FROM [表列宽设置] WHERE [表名称] = '显隐测试表' ORDER BY [_SortKey])", "精英商务助理数据库"))
         f.Close()
     End Sub
 
