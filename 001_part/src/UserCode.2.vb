@@ -63,9 +63,9 @@ Partial Public Module UserCode
 
 #Region "打开网站"
     Public Sub Au6Sftyw6dNCly0mW(ByVal e As Foxtable.ControlEventArgs)
-        Dim p As New System.Diagnostics.Process
-        ' Passing a URL as the file name lets the shell open it in the default browser.
-        p.StartInfo.FileName = "http://www.vendor.example/"      '非.exe的可执行文件，如.url,.rar,.doc,.mp3,.pdf等
+        Dim p As New Foxtable.Process
+        ' The host opens a URL in the default browser.
+        p.Open("http://www.vendor.example/")      '非.exe的可执行文件，如.url,.rar,.doc,.mp3,.pdf等
         p.Start()
     End Sub
 
@@ -73,8 +73,8 @@ Partial Public Module UserCode
 
 #Region "友情链接"
     Public Sub AktqNxsgThyDpyNBu(ByVal e As Foxtable.ControlEventArgs)
-        Dim p As New System.Diagnostics.Process
-        p.StartInfo.FileName = "http://www.partner.example"      '非.exe的可执行文件，如.url,.rar,.doc,.mp3,.pdf等
+        Dim p As New Foxtable.Process
+        p.Open("http://www.partner.example")      '非.exe的可执行文件，如.url,.rar,.doc,.mp3,.pdf等
         p.Start()
     End Sub
 

@@ -10,7 +10,7 @@ CREATE TABLE [备忘录] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [_SortK
   [备忘录内容] BLOB, [备忘录文本内容] TEXT, [全部字段内容] TEXT, [创建日期] DATETIME, [更新日期] DATETIME);
 CREATE TABLE [公司信息] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [_SortKey] REAL, [单位名] TEXT, [公司地址省] TEXT, [公司地址市] TEXT, [公司地址] TEXT, [公司邮政编码] TEXT, [公司电话] TEXT, [创建日期] DATETIME, [更新日期] DATETIME);
 CREATE TABLE [家庭成员] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [_SortKey] REAL, [家庭成员] TEXT, [性别] TEXT, [生日] DATETIME, [备注] TEXT, [创建时间] DATETIME, [更新时间] DATETIME);
-CREATE TABLE [货币类型] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [_SortKey] REAL, [货币名称] TEXT, [货币代码] TEXT, [汇率] REAL, [创建时间] DATETIME, [更新时间] DATETIME);
+CREATE TABLE [货币类型] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [_SortKey] REAL, [货币名称] TEXT, [货币代码] TEXT, [汇率] DOUBLE, [创建时间] DATETIME, [更新时间] DATETIME);
 CREATE TABLE [账户名称] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [_SortKey] REAL, [账户名称] TEXT, [基本账户] TEXT, [账户币种] TEXT, [初始金额] DECIMAL, [当前金额] DECIMAL, [备注] TEXT, [创建时间] DATETIME, [更新时间] DATETIME);
 CREATE TABLE [流水账] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [_SortKey] REAL, [发生日期] DATETIME, [账户名称] TEXT, [收支基本类型] TEXT, [收入支出类型] TEXT, [流水账类型] INTEGER, [收入] DECIMAL, [支出] DECIMAL, [备注] TEXT, [记账时间] DATETIME, [更新时间] DATETIME);
 CREATE TABLE [收支汇总表] ([_Identify] INTEGER PRIMARY KEY AUTOINCREMENT, [_SortKey] REAL, [发生日期] DATETIME, [收支基本类型] TEXT, [收入支出类型] TEXT, [金额] DECIMAL, [生成时间] DATETIME);

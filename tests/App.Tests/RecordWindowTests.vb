@@ -157,9 +157,9 @@ Public Class RecordWindowTests
             Assert.False(Ctl("货币类型管理", "Btn_增加").Visible)
             Assert.Equal(CDate(t.Current("创建时间")).ToString("yyyy年MM月dd日 HH:mm:ss"), Ctl("货币类型管理", "Txt_创建时间").Text)
             Ctl("货币类型管理", "Txt_货币名称").Value = "测试币"
-            Ctl("货币类型管理", "Txt_汇率").Value = "6.5"
+            Ctl("货币类型管理", "Txt_汇率").Value = "0.91"
             Assert.Equal("测试币", t.Current("货币名称"))
-            Assert.Equal(6.5, t.Current("汇率"))
+            Assert.Equal(0.91, CDbl(t.Current("汇率")))
             Ctl("货币类型管理", "Btn_取消").PerformClick()
             Assert.Equal(count, t.Rows.Count)
             Assert.False(Ctl("货币类型管理", "Txt_货币名称").Enabled)

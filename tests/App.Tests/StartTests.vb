@@ -30,6 +30,9 @@ Public Class StartTests
         Assert.Equal("2.00 Build20250329 标准版", Forms("关于我们窗口").Controls("LblVersion").Text)
         TestProject.Raise(Forms("关于我们窗口").Controls("Lbl_邮件").BaseControl, "OnClick", EventArgs.Empty)
         Assert.Equal("mailto:service@support.example", Host.Launched(0))
+        TestProject.Raise(Forms("关于我们窗口").Controls("Lbl_网站").BaseControl, "OnClick", EventArgs.Empty)
+        TestProject.Raise(Forms("关于我们窗口").Controls("Lbl_合作伙伴").BaseControl, "OnClick", EventArgs.Empty)
+        Assert.Equal({"http://www.partner.example", "http://www.vendor.example/"}, Host.Launched.Take(2).ToArray())
         Forms("关于我们窗口").Close()
     End Sub
 
