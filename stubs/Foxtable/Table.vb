@@ -293,9 +293,11 @@ Namespace Foxtable
             If _grid Is Nothing Then Return
             ' Mono's GetLastColumn finds none.
             Dim last = _grid.Columns.Cast(Of DataGridViewColumn).Where(Function(c) c.Visible).OrderBy(Function(c) c.DisplayIndex).LastOrDefault()
+            ' Mono fills a column again only when its mode changes: a width set since is so replaced.
             For Each c As DataGridViewColumn In _grid.Columns
-                c.AutoSizeMode = If(_extendLastCol AndAlso c Is last, DataGridViewAutoSizeColumnMode.Fill, DataGridViewAutoSizeColumnMode.NotSet)
+                c.AutoSizeMode = DataGridViewAutoSizeColumnMode.NotSet
             Next
+            If _extendLastCol AndAlso last IsNot Nothing Then last.AutoSizeMode = DataGridViewAutoSizeColumnMode.Fill
         End Sub
 
         Private _listMode As Boolean
