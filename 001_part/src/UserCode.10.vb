@@ -9,22 +9,24 @@ Partial Public Module UserCode
     ' 功能：同增加，但不新增行、不写创建时间，也不清空当前行
     '**************************
     Public Sub 货币类型修改(ByVal e As Foxtable.ControlEventArgs)
-        Dim Frm As Foxtable.WinForm.Form = e.Form
         If Tables("货币类型").Current Is Nothing Then Exit Sub
-        Tables("货币类型").AllowEdit = True
-        Frm.Controls("Tbl_货币类型").Enabled = False
+        打开修改(e, "货币类型", "Tbl_货币类型", {"Txt_货币名称", "Txt_货币代码", "Txt_汇率"})
+    End Sub
 
-        Frm.Controls("Btn_增加").Visible = False
-        Frm.Controls("Btn_修改").Visible = False
-        Frm.Controls("Btn_删除").Visible = False
-        Frm.Controls("Btn_确定").Visible = True
-        Frm.Controls("Btn_取消").Visible = True
-
-        Frm.Controls("Txt_货币名称").Enabled = True
-        Frm.Controls("Txt_货币代码").Enabled = True
-        Frm.Controls("Txt_汇率").Enabled = True
-        Frm.Controls("Txt_货币名称").Select()
+    '************修改：锁住列表，打开输入框，按钮换成确定和取消，选中第一个输入框******************
+    Private Sub 打开修改(ByVal e As Foxtable.ControlEventArgs, ByVal tableName As String, ByVal listName As String, ByVal inputs As String())
+        Tables(tableName).AllowEdit = True
+        e.Form.Controls(listName).Enabled = False
+        For Each name As String In inputs
+            e.Form.Controls(name).Enabled = True
+        Next
+        e.Form.Controls("Btn_确定").Visible = True
+        e.Form.Controls("Btn_取消").Visible = True
+        e.Form.Controls("Btn_增加").Visible = False
+        e.Form.Controls("Btn_删除").Visible = False
+        e.Form.Controls("Btn_修改").Visible = False
         Vars("g_EditFlag") = 2
+        e.Form.Controls(inputs(0)).Select()
     End Sub
 
     '************货币类型确定：保存后按取消恢复按钮和输入框******************
@@ -40,21 +42,7 @@ Partial Public Module UserCode
     '**************************
     Public Sub 账户名称修改(ByVal e As Foxtable.ControlEventArgs)
         If Tables("账户名称").Current Is Nothing Then Exit Sub
-        e.Form.Controls("LstViewAccount").Enabled = False
-        Tables("账户名称").AllowEdit = True
-        e.Form.Controls("Txt_初始金额").Enabled = True
-        e.Form.Controls("Txt_当前金额").Enabled = True
-        e.Form.Controls("Txt_账户名称").Enabled = True
-        e.Form.Controls("Comb_基本账户").Enabled = True
-        e.Form.Controls("Comb_账户币种").Enabled = True
-        e.Form.Controls("Txt_备注").Enabled = True
-        e.Form.Controls("Btn_确定").Visible = True
-        e.Form.Controls("Btn_取消").Visible = True
-        e.Form.Controls("Btn_增加").Visible = False
-        e.Form.Controls("Btn_删除").Visible = False
-        e.Form.Controls("Btn_修改").Visible = False
-        Vars("g_EditFlag") = 2
-        e.Form.Controls("Txt_账户名称").Select()
+        打开修改(e, "账户名称", "LstViewAccount", {"Txt_账户名称", "Txt_初始金额", "Txt_当前金额", "Comb_基本账户", "Comb_账户币种", "Txt_备注"})
     End Sub
 
     '************账户名称确定：保存、恢复按钮，并按载入事件重新填充列表******************
@@ -185,18 +173,7 @@ Partial Public Module UserCode
 
     Public Sub 收入支出类型修改(ByVal e As Foxtable.ControlEventArgs)
         If Tables("收入支出类型").Current Is Nothing Then Exit Sub
-        Tables("收入支出类型").AllowEdit = True
-        e.Form.Controls("LstView_收入支出类型").Enabled = False
-        e.Form.Controls("Txt_收入支出类型").Enabled = True
-        e.Form.Controls("Comb_基本收支类型").Enabled = True
-        e.Form.Controls("Txt_备注").Enabled = True
-        e.Form.Controls("Btn_确定").Visible = True
-        e.Form.Controls("Btn_取消").Visible = True
-        e.Form.Controls("Btn_增加").Visible = False
-        e.Form.Controls("Btn_删除").Visible = False
-        e.Form.Controls("Btn_修改").Visible = False
-        Vars("g_EditFlag") = 2
-        e.Form.Controls("Txt_收入支出类型").Select()
+        打开修改(e, "收入支出类型", "LstView_收入支出类型", {"Txt_收入支出类型", "Comb_基本收支类型", "Txt_备注"})
     End Sub
 
     Public Sub 收入支出类型删除(ByVal e As Foxtable.ControlEventArgs)
