@@ -108,11 +108,7 @@ Namespace Foxtable
                                                     End Sub
                     AddHandler _grid.CellEndEdit, Sub(s, a) TryCast(_grid.Rows(a.RowIndex).DataBoundItem, DataRowView)?.EndEdit()
                     AddHandler _grid.MouseDown, Sub(s, a) KeepClickedRow(_grid.HitTest(a.X, a.Y))
-                    ' A combo column's list rows are as high as the font's Latin lines, as the form combos' were.
-                    AddHandler _grid.EditingControlShowing, Sub(s, a)
-                                                                Dim box = TryCast(a.Control, ComboBox)
-                                                                If box IsNot Nothing Then box.ItemHeight = TextRenderer.MeasureText("中", box.Font).Height
-                                                            End Sub
+                    AddHandler _grid.EditingControlShowing, Sub(s, a) If TypeOf a.Control Is ComboBox Then WinForm.ComboBox.FitRows(DirectCast(a.Control, ComboBox))
                     AddHandler _grid.CellClick, Sub() Host.RaiseTableEvent(_dataTable.Name, "Click", New CellClickEventArgs(Me))
                     AddHandler _grid.CellDoubleClick, Sub() Host.RaiseTableEvent(_dataTable.Name, "DoubleClick", New CellClickEventArgs(Me))
                     AddHandler _grid.KeyUp, Sub(s, a) Host.RaiseTableEvent(_dataTable.Name, "KeyUp", New KeyEventArgs(a, Me))

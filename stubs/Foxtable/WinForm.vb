@@ -432,12 +432,17 @@ Namespace Foxtable.WinForm
         Sub New(form As Form, name As String, base As SWF.ComboBox)
             MyBase.New(form, name, base)
             AddHandler base.TextChanged, Sub() WriteValue()
-            ' Mono's list rows are as high as the font's Latin lines: Chinese text in a larger font is not drawn in them.
-            AddHandler base.FontChanged, Sub() base.ItemHeight = TextRenderer.MeasureText("中", base.Font).Height
+            AddHandler base.FontChanged, Sub() FitRows(base)
             AddHandler base.DropDown, Sub()
                                           Dim clicked = SWF.Control.MouseButtons <> MouseButtons.None
                                           If Not Reopening AndAlso Definition?.@DropDownOpening IsNot Nothing Then base.BeginInvoke(Sub() Reopen(clicked))
                                       End Sub
+        End Sub
+
+        ''' <summary>Mono's list rows are as high as the font's Latin lines: Chinese text in a larger font is not drawn in them.
+        ''' The rows get the height of a Chinese character in the box's font.</summary>
+        Friend Shared Sub FitRows(box As SWF.ComboBox)
+            box.ItemHeight = TextRenderer.MeasureText("中", box.Font).Height
         End Sub
 
         ''' <summary>Mono sizes the list before the DropDown handler fills it, and opens none on a click while it is empty:
