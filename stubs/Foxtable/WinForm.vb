@@ -513,9 +513,9 @@ Namespace Foxtable.WinForm
         End Sub
     End Class
 
-    ''' <summary>The forms' drop-down box. Mono raises no TextChanged when an item is chosen whose text the box showed
-    ''' before another text, and keeps the selected index when the text leaves its item, so that choosing that item again
-    ''' changes nothing: here both go as in WinForms.</summary>
+    ''' <summary>The forms' drop-down box. Mono raises no TextChanged when an item is chosen, typed or pasted whose text
+    ''' the box showed before another text, and keeps the selected index when the text leaves its item, so that choosing
+    ''' that item again changes nothing: here both go as in WinForms.</summary>
     Friend Class DropDownBox
         Inherits SWF.ComboBox
         Private _raisedText As String = ""
@@ -539,6 +539,13 @@ Namespace Foxtable.WinForm
             If _clearing Then Return
             If Text <> _raisedText Then OnTextChanged(EventArgs.Empty)
             MyBase.OnSelectedIndexChanged(e)
+        End Sub
+
+        ''' <summary>The keys reach the edit field through the box (WM_KEYDOWN, WM_KEYUP, WM_CHAR): a text they type or paste
+        ''' raises TextChanged here where Mono raised none.</summary>
+        Protected Overrides Sub WndProc(ByRef m As Message)
+            MyBase.WndProc(m)
+            If m.Msg >= &H100 AndAlso m.Msg <= &H102 AndAlso Text <> _raisedText Then OnTextChanged(EventArgs.Empty)
         End Sub
     End Class
 

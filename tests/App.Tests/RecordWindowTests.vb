@@ -123,6 +123,32 @@ Public Class RecordWindowTests
         Assert.Equal(1L, StoredCount("公司信息", "单位名", name))
     End Sub
 
+    ''' <summary>Types into a control as the keyboard does: one WM_CHAR message a character.</summary>
+    Private Shared Sub TypeInto(c As System.Windows.Forms.Control, text As String)
+        Dim wndProc = GetType(System.Windows.Forms.Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+        For Each ch In text
+            wndProc.Invoke(c, New Object() {Message.Create(c.Handle, &H102, New IntPtr(AscW(ch)), IntPtr.Zero)})
+        Next
+    End Sub
+
+    <Fact>
+    Sub AnItemTypedAfterAddIsStoredAlsoAfterACorrection()
+        Dim names = {Unique("工资"), Unique("奖金")}
+        Forms("收入支出类型管理").Open()
+        Try
+            For Each name In names
+                Ctl("收入支出类型管理", "Btn_增加").PerformClick()
+                Ctl("收入支出类型管理", "Txt_收入支出类型").Value = name
+                TypeInto(Ctl("收入支出类型管理", "Comb_基本收支类型").BaseControl, "收入x" & ChrW(8))
+                Ctl("收入支出类型管理", "Btn_确定").PerformClick()
+            Next
+            Dim cmd As New SQLCommand With {.ConnectionName = "精英商务助理数据库", .CommandText = "Select Count(*) From {收入支出类型} Where [基本收支类型] = '收入' And [收入支出类型] In ('" & String.Join("','", names) & "')"}
+            Assert.Equal(2L, CLng(cmd.ExecuteScalar()))
+        Finally
+            Forms("收入支出类型管理").Close()
+        End Try
+    End Sub
+
     <Fact>
     Sub LedgerAndTransferEntriesOpenOnANewRowThatConfirmStores()
         Dim from = Unique("转出"), target = Unique("转入")
