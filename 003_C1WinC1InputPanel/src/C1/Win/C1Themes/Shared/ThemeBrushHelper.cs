@@ -97,6 +97,8 @@ namespace C1.Win.C1Themes.Shared
                 }
             }
 
+            ReleaseInnerBrush();
+
             if (_brush == null)
             {
                 _innerBrush = null;
