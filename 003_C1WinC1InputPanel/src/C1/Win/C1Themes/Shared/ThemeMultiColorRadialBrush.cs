@@ -9,7 +9,7 @@ namespace C1.Win.C1Themes.Shared
     internal class ThemeMultiColorRadialBrush : ThemeRadialBrush
     {
         /// <summary>
-        /// Null until set or decoded; GetBrush then assigns null to the gradient brush.
+        /// Null until set or decoded; GetBrush then leaves the gradient brush's blend unset.
         /// </summary>
         private ColorBlend _interpolationColors;
 
@@ -75,7 +75,10 @@ namespace C1.Win.C1Themes.Shared
             }
 
             PathGradientBrush brush = CreateBrush(brushRect);
-            brush.InterpolationColors = _interpolationColors;
+            if (_interpolationColors != null)
+            {
+                brush.InterpolationColors = _interpolationColors;
+            }
 
             return brush;
         }
