@@ -1213,9 +1213,9 @@ namespace C1.Win.C1InputPanel
                 if (_defaultPadding != value)
                 {
                     _defaultPadding = value;
-                    // The base notification is raised explicitly because the base Padding is never
-                    // changed. The override then calls ReapplyTheme.
-                    base.OnPaddingChanged(EventArgs.Empty);
+                    // The notification is raised explicitly because the base Padding is never
+                    // changed. The override calls ReapplyTheme.
+                    this.OnPaddingChanged(EventArgs.Empty);
                 }
             }
         }
