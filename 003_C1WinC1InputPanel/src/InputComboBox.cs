@@ -620,7 +620,7 @@ namespace C1.Win.C1InputPanel
 							this.valueMember = new BindingMemberInfo("");
 							if (isItemsArray)
 							{
-								this.displayManager = null;
+								newDisplayManager = null;
 							}
 						}
 						else if (this.valueMember.BindingMember.Length > 0)
