@@ -643,7 +643,7 @@ namespace C1.Win.C1InputPanel
 
 		ControlBindingsCollection IBindableComponent.DataBindings
 		{
-			get { return _dataBindings; }
+			get { return this.DataBindings; }
 		}
 
 		#endregion
@@ -1831,6 +1831,7 @@ namespace C1.Win.C1InputPanel
 				if (value != this.ErrorText)
 				{
 					this.XInputElement.ErrorText = value;
+					this.UpdateToolTip();
 				}
 			}
 		}
