@@ -211,7 +211,18 @@ namespace C1.Win.C1InputPanel
                         // DateFormat as the format provider. Text bound from a data source is
                         // therefore read in the same format the control displays, not in the
                         // thread culture.
-                        Value = ((IConvertible)value).ToDateTime(DateFormat);
+                        try
+                        {
+                            Value = ((IConvertible)value).ToDateTime(DateFormat);
+                        }
+                        catch (FormatException)
+                        {
+                            ValueIsNull = true;
+                        }
+                        catch (InvalidCastException)
+                        {
+                            ValueIsNull = true;
+                        }
                     }
                     else
                     {
