@@ -81,6 +81,9 @@ namespace C1.Win.C1InputPanel
                 InsertKeyMode = InsertKeyMode.Default;
             }
             SkipLiterals = InputUtil.Read(node, "skipLiterals", true);
+            // After AllowPromptAsInput and AsciiOnly: Mono's setters of those two make a new mask
+            // provider, which drops this setting.
+            ResetOnSpace = InputUtil.Read(node, "resetOnSpace", true);
             val = InputUtil.Read(node, "cutCopyMaskFormat", string.Empty);
             if (val.Length > 0)
             {
@@ -131,6 +134,7 @@ namespace C1.Win.C1InputPanel
                 writer.WriteAttributeString("promptChar", PromptChar.ToString());
             }
             InputUtil.Write(writer, "resetOnPrompt", ResetOnPrompt, true);
+            InputUtil.Write(writer, "resetOnSpace", ResetOnSpace, true);
             InputUtil.Write(writer, "allowPromptAsInput", AllowPromptAsInput, true);
             InputUtil.Write(writer, "hidePromptOnLeave", HidePromptOnLeave, false);
             InputUtil.Write(writer, "asciiOnly", AsciiOnly, false);
