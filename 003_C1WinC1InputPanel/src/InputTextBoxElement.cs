@@ -113,7 +113,7 @@ namespace C1.Win.C1InputPanel
 				switch ( m.Msg )
 				{
 					case NativeMethods.WM_CONTEXTMENU :
-						res = HandleContextMenu( ( uint ) ( int ) m.LParam );
+						res = HandleContextMenu( ( uint ) ( m.LParam.ToInt64() & 0xFFFFFFFFL ) );
 						// A handled message returns without base.WndProc so the default edit
 						// behaviour does not run too.
 						if ( res ) return;
