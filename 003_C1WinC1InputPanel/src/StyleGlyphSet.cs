@@ -275,6 +275,7 @@ namespace C1.Win.C1InputPanel
             {
                 using (var graphics = Graphics.FromImage(bmp))
                 {
+                    graphics.Clear(Color.White);
                     graphics.DrawImage(img, 0, 0, width, height);
                 }
 
