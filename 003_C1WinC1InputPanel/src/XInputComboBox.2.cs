@@ -612,7 +612,7 @@ namespace C1.Win.C1InputPanel
 		{
 			// Redraws only when the enabled state actually flipped. The null check covers calls
 			// made before Initialize creates the elements.
-			if(textBoxElement != null && (Enabled ^ ((oldFlags & ElementFlags.Disabled) == ElementFlags.Disabled)))
+			if(textBoxElement != null && (Enabled == ((oldFlags & ElementFlags.Disabled) == ElementFlags.Disabled)))
 				Invalidate();
 		}
 
