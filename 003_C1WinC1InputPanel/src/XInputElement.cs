@@ -561,8 +561,7 @@ namespace C1.Win.C1InputPanel
 			// Design mode HitTest(). Return 'this' if pt is within our bounds.
 			Rectangle r = this.RenderStyle.Margins.Deflate(this.Bounds);
 			bool visible = this.Visible;
-			bool hitTestable = this.HitTestable;
-			if (visible && r.Contains(pt) && hitTestable)
+			if (visible && r.Contains(pt))
 			{
 				return this;
 			}
