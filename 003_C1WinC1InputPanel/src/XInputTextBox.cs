@@ -239,8 +239,8 @@ namespace C1.Win.C1InputPanel
 			if (_textBoxElement != null)
 			{
 				// Invalidate only when the enabled state actually flipped: the current Enabled
-				// differs from the Disabled bit in the old flags.
-				if (this.Enabled ^ (((int)oldFlags & (int)C1.Framework.Element.ElementFlags.Disabled) == (int)C1.Framework.Element.ElementFlags.Disabled))
+				// matches the Disabled bit in the old flags.
+				if (this.Enabled == (((int)oldFlags & (int)C1.Framework.Element.ElementFlags.Disabled) == (int)C1.Framework.Element.ElementFlags.Disabled))
 					Invalidate();
 			}
 		}
