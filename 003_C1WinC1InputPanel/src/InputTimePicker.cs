@@ -198,7 +198,20 @@ namespace C1.Win.C1InputPanel
 					else if (value is DBNull)
 						ValueIsNull = true;
 					else if (value is IConvertible)
-						XInputTimePicker.Value = ((IConvertible)value).ToDateTime(TimeFormat);
+					{
+						try
+						{
+							XInputTimePicker.Value = ((IConvertible)value).ToDateTime(TimeFormat);
+						}
+						catch (FormatException)
+						{
+							ValueIsNull = true;
+						}
+						catch (InvalidCastException)
+						{
+							ValueIsNull = true;
+						}
+					}
 					else
 						ValueIsNull = true;
 				}
