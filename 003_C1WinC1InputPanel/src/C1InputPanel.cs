@@ -2527,7 +2527,7 @@ namespace C1.Win.C1InputPanel
             {
                 // WM_CONTEXTMENU carries screen coordinates in lParam, or 0xffffffff when it comes
                 // from the keyboard. HandleCtxMenu decodes both forms.
-                if (HandleCtxMenu((uint)(int)m.LParam))
+                if (HandleCtxMenu((uint)(m.LParam.ToInt64() & 0xFFFFFFFFL)))
                 {
                     return;
                 }
