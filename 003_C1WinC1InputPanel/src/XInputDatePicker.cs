@@ -413,7 +413,7 @@ namespace C1.Win.C1InputPanel
 
 		protected override void OnStateChanged(ElementFlags oldFlags)
 		{
-			if (_textArea != null && Enabled != ((oldFlags & ElementFlags.Disabled) == ElementFlags.Disabled))
+			if (_textArea != null && Enabled == ((oldFlags & ElementFlags.Disabled) == ElementFlags.Disabled))
 				Invalidate();
 		}
 

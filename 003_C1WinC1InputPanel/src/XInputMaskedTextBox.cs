@@ -244,7 +244,7 @@ namespace C1.Win.C1InputPanel
 		{
 			// Repaints only when the enabled state has actually changed, comparing the new state
 			// with the old Disabled flag.
-			if (this._maskedTextBoxElement != null && (this.Enabled ^ (oldFlags & Element.ElementFlags.Disabled) == Element.ElementFlags.Disabled))
+			if (this._maskedTextBoxElement != null && (this.Enabled == ((oldFlags & Element.ElementFlags.Disabled) == Element.ElementFlags.Disabled)))
 			{
 				this.Invalidate();
 			}

@@ -568,9 +568,9 @@ namespace C1.Win.C1InputPanel
 		
 		protected override void OnStateChanged(ElementFlags oldFlags)
 		{
-			// Redraws only when the enabled state actually changed; the XOR compares the current
-			// state with the old disabled flag.
-			if (_textBoxElem != null && (Enabled ^ ((oldFlags & ElementFlags.Disabled) == ElementFlags.Disabled)))
+			// Redraws only when the enabled state actually changed, that is when the current state
+			// matches the old disabled flag.
+			if (_textBoxElem != null && (Enabled == ((oldFlags & ElementFlags.Disabled) == ElementFlags.Disabled)))
 			{
 				Invalidate();
 			}
