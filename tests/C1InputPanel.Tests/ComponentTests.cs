@@ -106,6 +106,23 @@ namespace C1InputPanel.Tests
             Assert.Equal(new TimeSpan(7, 8, 0), picker.Value);
             Assert.Equal("07 h 08", picker.Text);
         }
+
+        [Fact]
+        public void BoundValue_ThatIsNoDateOrTime_ClearsThePicker()
+        {
+            var date = Ready(new InputDatePicker());
+            date.Value = new DateTime(2024, 3, 5);
+            date.BoundValue = "no date";
+            Assert.True(date.ValueIsNull);
+            date.Value = new DateTime(2024, 3, 5);
+            date.BoundValue = 5;
+            Assert.True(date.ValueIsNull);
+
+            var time = Ready(new InputTimePicker());
+            time.Value = new TimeSpan(7, 8, 0);
+            time.BoundValue = "no time";
+            Assert.True(time.ValueIsNull);
+        }
     }
 
     public class ComboBoxTests : ComponentTestBase
@@ -166,6 +183,16 @@ namespace C1InputPanel.Tests
             Assert.Equal(300, copy.SpinButtonPressDelay);
             Assert.False(copy.ShowSpinButtons);
             Assert.Equal(150, copy.SpinButtonPressInterval);
+        }
+
+        [Fact]
+        public void MaskedTextBox_RoundTrip_KeepsResetOnSpace()
+        {
+            var box = Ready(new InputMaskedTextBox { Mask = "000-0000", ResetOnSpace = false });
+            var copy = Ready(new InputMaskedTextBox());
+            copy.Load(Save(box));
+            Assert.Equal("000-0000", copy.Mask);
+            Assert.False(copy.ResetOnSpace);
         }
     }
 
