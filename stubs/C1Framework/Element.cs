@@ -109,9 +109,9 @@ namespace C1.Framework
         {
             None = 0,
             /// <summary>The mouse is over the element.</summary>
-            Hot = 0x1,
+            Hot = 0x200,
             IsHot = Hot,
-            Pressed = 0x2,
+            Pressed = 0x400,
             /// <summary>Set while the element itself is disabled.</summary>
             Disabled = 0x4,
             /// <summary>Set while the element itself is enabled.</summary>
@@ -123,9 +123,9 @@ namespace C1.Framework
             HitTestable = 0x80,
             Dirty = 0x100,
             /// <summary>The size is to be measured again on the next layout.</summary>
-            DirtyMeasure = 0x200,
+            DirtyMeasure = 0x1,
             /// <summary>The width is measured from the content.</summary>
-            AutoWidth = 0x400,
+            AutoWidth = 0x2,
             PreferredWidth = AutoWidth,
             /// <summary>The height is measured from the content.</summary>
             AutoHeight = 0x800,
