@@ -122,17 +122,17 @@ namespace C1.Win.C1InputPanel
 			{
 				if (_inputCheckBox != null)
 				{
-					// Bit 1024 of the old flags holds the previous pressed state; the owner is
+					// The Pressed bit of the old flags holds the previous pressed state; the owner is
 					// updated only when pressed actually flips, so repeated state changes raise no
 					// duplicate notifications.
-					if ((IsPressed && (((int)oldFlags & 1024) != 1024)) || (!IsPressed && (((int)oldFlags & 1024) == 1024)))
+					if ((IsPressed && ((oldFlags & ElementFlags.Pressed) != ElementFlags.Pressed)) || (!IsPressed && ((oldFlags & ElementFlags.Pressed) == ElementFlags.Pressed)))
 					{
 						_inputCheckBox.IsPressed = this.IsPressed;
 						_inputCheckBox.OnPressedChanged();
 					}
-					// Bit 512 of the old flags holds the previous hot state, compared the same way
+					// The Hot bit of the old flags holds the previous hot state, compared the same way
 					// as the pressed bit above.
-					if ((IsHot && (((int)oldFlags & 512) != 512)) || (!IsHot && (((int)oldFlags & 512) == 512)))
+					if ((IsHot && ((oldFlags & ElementFlags.Hot) != ElementFlags.Hot)) || (!IsHot && ((oldFlags & ElementFlags.Hot) == ElementFlags.Hot)))
 					{
 						_inputCheckBox.IsHot = this.IsHot;
 						_inputCheckBox.OnHotChanged();
