@@ -408,47 +408,47 @@ namespace C1.Win.C1InputPanel
                             lbl.Text = string.Format("{0}:", prompt);
                             _ob.Items.Add(lbl);
 
-                            InputNumericBox num1 = new InputNumericBox();
-                            num1.Format = "0";
-                            num1.Width = NUMERIC_WIDTH;
+                            InputNumericBox integerNum = new InputNumericBox();
+                            integerNum.Format = "0";
+                            integerNum.Width = NUMERIC_WIDTH;
                             if (pd.IsReadOnly)
                             {
-                                num1.ReadOnly = true;
+                                integerNum.ReadOnly = true;
                             }
                             // The range matches the integer type, for example Int16 gives -32768
                             // to 32767, so out-of-range input cannot reach the source.
                             switch (code)
                             {
                                 case TypeCode.Int16:
-                                    num1.Minimum = Convert.ToDecimal(Int16.MinValue);
-                                    num1.Maximum = Convert.ToDecimal(Int16.MaxValue);
+                                    integerNum.Minimum = Convert.ToDecimal(Int16.MinValue);
+                                    integerNum.Maximum = Convert.ToDecimal(Int16.MaxValue);
                                     break;
                                 case TypeCode.Int32:
-                                    num1.Minimum = Convert.ToDecimal(Int32.MinValue);
-                                    num1.Maximum = Convert.ToDecimal(Int32.MaxValue);
+                                    integerNum.Minimum = Convert.ToDecimal(Int32.MinValue);
+                                    integerNum.Maximum = Convert.ToDecimal(Int32.MaxValue);
                                     break;
                                 case TypeCode.Int64:
-                                    num1.Minimum = Convert.ToDecimal(Int64.MinValue);
-                                    num1.Maximum = Convert.ToDecimal(Int64.MaxValue);
+                                    integerNum.Minimum = Convert.ToDecimal(Int64.MinValue);
+                                    integerNum.Maximum = Convert.ToDecimal(Int64.MaxValue);
                                     break;
                                 case TypeCode.UInt16:
-                                    num1.Minimum = Convert.ToDecimal(UInt16.MinValue);
-                                    num1.Maximum = Convert.ToDecimal(UInt16.MaxValue);
+                                    integerNum.Minimum = Convert.ToDecimal(UInt16.MinValue);
+                                    integerNum.Maximum = Convert.ToDecimal(UInt16.MaxValue);
                                     break;
                                 case TypeCode.UInt32:
-                                    num1.Minimum = Convert.ToDecimal(UInt32.MinValue);
-                                    num1.Maximum = Convert.ToDecimal(UInt32.MaxValue);
+                                    integerNum.Minimum = Convert.ToDecimal(UInt32.MinValue);
+                                    integerNum.Maximum = Convert.ToDecimal(UInt32.MaxValue);
                                     break;
                                 case TypeCode.UInt64:
-                                    num1.Minimum = Convert.ToDecimal(UInt64.MinValue);
-                                    num1.Maximum = Convert.ToDecimal(UInt64.MaxValue);
+                                    integerNum.Minimum = Convert.ToDecimal(UInt64.MinValue);
+                                    integerNum.Maximum = Convert.ToDecimal(UInt64.MaxValue);
                                     break;
                             }
-                            _ob.Items.Add(num1);
-                            AddBinding(num1, "BoundValue", name);
+                            _ob.Items.Add(integerNum);
+                            AddBinding(integerNum, "BoundValue", name);
 
                             AutoName(lbl, "lbl", name);
-                            AutoName(num1, "num", name);
+                            AutoName(integerNum, "num", name);
                             break;
 
                         // date time picker
