@@ -83,12 +83,12 @@ namespace C1.Win.C1InputPanel
 		{
 			// Each flag is compared with its old value, so the owner is notified only for the flag
 			// that actually changed.
-			if (IsPressed != (((int) oldFlags & (int) ElementFlags.Pressed) == (int) ElementFlags.Pressed))
+			if (IsPressed != ((oldFlags & ElementFlags.Pressed) == ElementFlags.Pressed))
 			{
 				this._owner.ContentElement.IsPressed = IsPressed;
 				this._owner.OnPressedChanged();
 			}
-			if (IsHot != (((int) oldFlags & (int) ElementFlags.Hot) == (int) ElementFlags.Hot))
+			if (IsHot != ((oldFlags & ElementFlags.Hot) == ElementFlags.Hot))
 			{
 				this._owner.ContentElement.IsHot = IsHot;
 				this._owner.OnHotChanged();

@@ -247,7 +247,7 @@ namespace C1.Win.C1InputPanel
       {
         // Reapplies the theme only when the enabled state actually flips compared with the old
         // flags, not on hot or pressed changes.
-        if (this.Enabled == (((int)oldFlags & (int)Element.ElementFlags.Disabled) == (int)Element.ElementFlags.Disabled))
+        if (this.Enabled == ((oldFlags & Element.ElementFlags.Disabled) == Element.ElementFlags.Disabled))
         {
           this.ReapplyTheme();
         }

@@ -738,12 +738,12 @@ namespace C1.Win.C1InputPanel
         {
           // Compares against the old flags so the owner is notified only of real pressed or hot
           // transitions.
-          if (this.IsPressed != (((int)oldFlags & (int)Element.ElementFlags.Pressed) == (int)Element.ElementFlags.Pressed))
+          if (this.IsPressed != ((oldFlags & Element.ElementFlags.Pressed) == Element.ElementFlags.Pressed))
           {
             this.m_owner.IsPressed = this.IsPressed;
             this.m_owner.OnPressedChanged();
           }
-          if (this.IsHot != (((int)oldFlags & (int)Element.ElementFlags.Hot) == (int)Element.ElementFlags.Hot))
+          if (this.IsHot != ((oldFlags & Element.ElementFlags.Hot) == Element.ElementFlags.Hot))
           {
             this.m_owner.IsHot = this.IsHot;
             this.m_owner.OnHotChanged();

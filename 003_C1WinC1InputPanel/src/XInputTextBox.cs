@@ -240,7 +240,7 @@ namespace C1.Win.C1InputPanel
 			{
 				// Invalidate only when the enabled state actually flipped: the current Enabled
 				// matches the Disabled bit in the old flags.
-				if (this.Enabled == (((int)oldFlags & (int)C1.Framework.Element.ElementFlags.Disabled) == (int)C1.Framework.Element.ElementFlags.Disabled))
+				if (this.Enabled == ((oldFlags & C1.Framework.Element.ElementFlags.Disabled) == C1.Framework.Element.ElementFlags.Disabled))
 					Invalidate();
 			}
 		}
