@@ -91,8 +91,8 @@ Partial Public Module UserCode
         dlgFile.Filter = "Access文件|*.mdb"   '目前只支持Access数据库
         If dlgFile.ShowDialog() = System.Windows.Forms.DialogResult.OK Then
             System.Windows.Forms.MessageBox.Show("你选择的是:" + dlgFile.FileName, "文件名提示", System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Information)
+            e.Form.Controls("Txt_数据库文件名").Value = dlgFile.FileName
         End If
-        e.Form.Controls("Txt_数据库文件名").Value = dlgFile.FileName
     End Sub
 
 #End Region
