@@ -259,9 +259,9 @@ Partial Public Module UserCode
             ' initials and matched against 省拼音首字母.
             If OO_00oOO.Functions.Execute("中文字母判断", e.Sender.Text) = True Then
                 '中文查询
-                str = "[省]  Like  '%" & e.Sender.Text & "%'"
+                str = "[省]  Like  '%" & CStr(e.Sender.Text).Replace("'", "''") & "%'"
             Else
-                str = "[省拼音首字母]  Like  '%" + ChinesFunctions.GetPY(CStr(e.Sender.Text), True) + "%'"
+                str = "[省拼音首字母]  Like  '%" + ChinesFunctions.GetPY(CStr(e.Sender.Text), True).Replace("'", "''") + "%'"
             End If
             Cmb_省.Items.Clear()
             Cmb_省.ComboList = OO_00oOO.DataTables("行政区域").GetComboListString("省", str, "_Identify")
@@ -485,7 +485,7 @@ Partial Public Module UserCode
 
         ' The current row is deleted only when the answer is Yes.
         If Windows.Forms.MessageBox.Show("是否删除?", "请确认", Windows.Forms.MessageBoxButtons.YesNo, Windows.Forms.MessageBoxIcon.Question) = Windows.Forms.DialogResult.Yes Then
-            OO_00oOO.CurrentTable.Current.Delete()
+            If OO_00oOO.CurrentTable.Current IsNot Nothing Then OO_00oOO.CurrentTable.Current.Delete()
         End If
 
     End Sub
