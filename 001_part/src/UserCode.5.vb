@@ -143,9 +143,7 @@ Partial Public Module UserCode
         e.Form.Controls("LstViewAccount").Select()
 
         If Tables("账户名称").Current IsNot Nothing Then
-            Ls_当前数据行.Tag = Tables("账户名称").Current.DataRow
-            Ls_赋值.Current = Ls_当前数据行
-            Ls_赋值.Current.Selected = True
+            选中列表数据行(Ls_赋值, Tables("账户名称").Current("_Identify"))
         End If
     End Sub
 
@@ -229,9 +227,14 @@ Partial Public Module UserCode
         If System.DateTime.TryParse(e.Sender.Value, l_write) Then
             Dim l As New Lunar(l_write)
             ' The lunar year, month and day are put into a DateTime only so the picker can show
-            ' them. The value is not a calendar date.
-            Dim d As New DateTime(l.Year, l.Month, l.Day)
-            dtp.Value = d
+            ' them. The value is not a calendar date; a lunar day past the end of that calendar
+            ' month (the 30th of the second month) can't be shown, and the picker is cleared.
+            If l.Day > DateTime.DaysInMonth(l.Year, l.Month) Then
+                dtp.Value = Nothing
+            Else
+                Dim d As New DateTime(l.Year, l.Month, l.Day)
+                dtp.Value = d
+            End If
             ' WriteValue pushes the picker value into its bound field now, instead of waiting for
             ' the picker to lose focus.
             dtp.WriteValue()
