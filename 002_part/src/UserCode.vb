@@ -133,7 +133,7 @@ Public Module UserCode
 
         ' This reads AppTitle, AppVersion and SoftVersion, so the global variables must already be
         ' set.
-        BaseMainForm.Text = "欢迎使用" & Vars.Var("AppTitle") & "  " & Vars.Var("AppVersion") & "  " & Vars.Var("SoftVersion")
+        BaseMainForm.Text = Vars.Var("AppTitle") & "  " & Vars.Var("AppVersion") & "  " & Vars.Var("SoftVersion")
         '设置主窗体图标
         BaseMainForm.Icon = New System.Drawing.Icon(ProjectPath & "\Images\ECSPBA.ico")
         ApplicationMenu.BottomItems.Clear()
@@ -480,7 +480,7 @@ Public Module UserCode
             If objDataRow.Item("节点类型") = "0" Then
                 objNewTreeNode = objTreeNode.Nodes.Add(objDataRow.Item("节点编号"), objDataRow.Item("节点名称"), "MemoFolderClose16.ico")
             Else
-                objNewTreeNode = objTreeNode.Nodes.Add(objDataRow.Item("节点编号"), objDataRow.Item("节点名称"), "MemoClose16")
+                objNewTreeNode = objTreeNode.Nodes.Add(objDataRow.Item("节点编号"), objDataRow.Item("节点名称"), "MemoClose16.ico")
             End If
         Next
 
@@ -674,8 +674,8 @@ Public Module UserCode
         ' ProjectPath is joined to "Log\" with no separator, so it must end with a backslash. Each
         ' day gets one file named yyyyMMdd.txt.
         Dim sLogName As String = ProjectPath & "Log\" & sDate & ".txt"
-        ' hh gives a 12-hour hour with no AM or PM mark.
-        Dim sLogTime As String = "[" & Format(DateTime.Now, "yyyy年MM月dd日 hh:mm:ss") & "]"
+        ' HH gives a 24-hour hour.
+        Dim sLogTime As String = "[" & Format(DateTime.Now, "yyyy年MM月dd日 HH:mm:ss") & "]"
 
         ' A level outside 0 to 4 leaves sLevel as Nothing, which appends as an empty string.
         Select Case iLevel
@@ -701,7 +701,7 @@ Public Module UserCode
         FileSys.WriteAllText(sLogName, sName, True)
         FileSys.WriteAllText(sLogName, sContent, True)
         ' The line ending is written in ASCII.
-        FileSys.WriteAllText(sLogName, vbLf & vbCr & vbCrLf, True, System.Text.Encoding.ASCII)
+        FileSys.WriteAllText(sLogName, vbCrLf, True, System.Text.Encoding.ASCII)
 
     End Function
 #End Region
