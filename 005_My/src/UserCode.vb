@@ -68,7 +68,7 @@ Public Module UserCode
         If Not Forms("备忘录管理").Opened Then Exit Sub '如果备忘录管理窗体没有打开，退出
         Dim MemoList As RichTextBox = Forms("备忘录管理").Controls("SplitWinMemo").Panel1.BaseControl.Controls("MemoListText")
         ' These nodes also lock table editing and the memo list.
-        If e.Table.Current("节点类型") = "0" Or e.Table.Current("节点编号") = 1 Then
+        If e.Table.Current("节点类型") = "0" Or e.Table.Current("节点编号") = 0 Or e.Table.Current("节点编号") = 1 Then
             e.Table.AllowEdit = False
             MemoList.Enabled = False
             MemoList.Clear()
