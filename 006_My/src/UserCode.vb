@@ -172,12 +172,12 @@ Public Module UserCode
     Public Sub HandleMemoText_LinkClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.LinkClickedEventArgs)
         Dim Link As String = e.LinkText
         Dim oProcess As New Foxtable.Process()
-        If Link.IndexOf("http:///") <> 0 Then
+        If Link.IndexOf("://") > 0 Then
             oProcess.FileName = Link
             oProcess.Start()
         Else
             If Link.IndexOf(".") > 0 Then
-                oProcess.FileName = "http:///" + Link
+                oProcess.FileName = "http://" + Link
                 oProcess.Start()
             Else
                 MessageBox.Show("超链接地址格式不对", AppName, MessageBoxButtons.OK, MessageBoxIcon.Information)
