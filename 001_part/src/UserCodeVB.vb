@@ -37,11 +37,11 @@ Partial Public Module UserCode
                 Comb_In.ComboList = DataTables(Stdt).GetComboListString("县市", "省 = " & "'" & ProValue & "'")
             Else
                 If Functions.Execute("中文字母判断", CType(e.Sender, Foxtable.WinForm.ComboBox).Text) = True Then
-                    Strsql = "[县市]  Like  '%" & CType(e.Sender, Foxtable.WinForm.ComboBox).Text & "%' And [省] = '" & ProValue & "'"
+                    Strsql = "[县市]  Like  '%" & Replace(CType(e.Sender, Foxtable.WinForm.ComboBox).Text, "'", "''") & "%' And [省] = '" & ProValue & "'"
                 Else
                     ' Text that fails the 中文字母判断 check is turned into pinyin initials by GetPY,
                     ' then matched against the 市拼音首字母 column.
-                    Strsql = "[市拼音首字母]  Like  '%" & ChinesFunctions.GetPY(CType(e.Sender, Foxtable.WinForm.ComboBox).Text, True) & "%' And [省] = '" & ProValue & "'"
+                    Strsql = "[市拼音首字母]  Like  '%" & Replace(ChinesFunctions.GetPY(CType(e.Sender, Foxtable.WinForm.ComboBox).Text, True), "'", "''") & "%' And [省] = '" & ProValue & "'"
                 End If
                 CType(e.Sender, Foxtable.WinForm.ComboBox).Items.Clear()
                 CType(e.Sender, Foxtable.WinForm.ComboBox).ComboList = DataTables(Stdt).GetComboListString("县市", Strsql)
@@ -122,9 +122,9 @@ Partial Public Module UserCode
                 Comb_In.ComboList = DataTables(Stdt).GetComboListString("县市", "省 = " & "'" & ProValue & "'")
             Else
                 If Functions.Execute("中文字母判断", CType(e.Sender, Foxtable.WinForm.ComboBox).Text) = True Then
-                    Strsql = "[县市]  Like  '%" & CType(e.Sender, Foxtable.WinForm.ComboBox).Text & "%' And [省] = '" & ProValue & "'"
+                    Strsql = "[县市]  Like  '%" & Replace(CType(e.Sender, Foxtable.WinForm.ComboBox).Text, "'", "''") & "%' And [省] = '" & ProValue & "'"
                 Else
-                    Strsql = "[市拼音首字母]  Like  '%" & ChinesFunctions.GetPY(CType(e.Sender, Foxtable.WinForm.ComboBox).Text, True) & "%' And [省] = '" & ProValue & "'"
+                    Strsql = "[市拼音首字母]  Like  '%" & Replace(ChinesFunctions.GetPY(CType(e.Sender, Foxtable.WinForm.ComboBox).Text, True), "'", "''") & "%' And [省] = '" & ProValue & "'"
                 End If
                 CType(e.Sender, Foxtable.WinForm.ComboBox).Items.Clear()
                 CType(e.Sender, Foxtable.WinForm.ComboBox).ComboList = DataTables(Stdt).GetComboListString("县市", Strsql)
