@@ -109,6 +109,10 @@ Public Class ContactTests
         combo.Text = "j's"
         Assert.Equal("", combo.ComboList)
         combo.Text = ""
+        Dim company As WinForm.ComboBox = ContactWindow().Controls("Comb_公司地址省")
+        company.Text = "广'"
+        Assert.Equal("", company.ComboList)
+        company.Text = ""
     End Sub
 
     <Fact>
@@ -177,6 +181,10 @@ Public Class ContactTests
         f.Controls("ChkBox_闰月").Checked = True
         lunar.Value = #2/16/2023#
         Assert.Equal(#4/6/2023#, row("阳历生日"))
+        ' 2001-03-24 is the 30th of the second lunar month, a day that no calendar February has.
+        solar.Value = #3/24/2001#
+        Assert.Equal(#3/24/2001#, row("阳历生日"))
+        Assert.Null(row("农历生日"))
         row.Delete()
         DataTables("通讯录").Save()
     End Sub

@@ -90,6 +90,9 @@ Public Class DataSourceTests
         DialogAnswers.Answer("Save|" & newFile, "OK")
         Forms("创建新数据库窗口").Controls("Btn_浏览").PerformClick()
         Assert.Equal(newFile, Forms("创建新数据库窗口").Controls("Txt_数据库文件名").Value)
+        DialogAnswers.Answer("Cancel")
+        Forms("创建新数据库窗口").Controls("Btn_浏览").PerformClick()
+        Assert.Equal(newFile, Forms("创建新数据库窗口").Controls("Txt_数据库文件名").Value)
         Forms("创建新数据库窗口").Close()
     End Sub
 

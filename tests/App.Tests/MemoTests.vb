@@ -111,6 +111,15 @@ Public Class MemoTests
     End Sub
 
     <Fact>
+    Sub ClickingALinkInAMemoOpensIt()
+        Forms("备忘录管理").Open()
+        For Each link In {"www.example.com", "https://secure.example/"}
+            Raise(Editor("MemoText"), "OnLinkClicked", New LinkClickedEventArgs(link))
+        Next
+        Assert.Equal({"https://secure.example/", "http://www.example.com"}, Host.Launched.Take(2).ToArray())
+    End Sub
+
+    <Fact>
     Sub TypingIntoTheFocusedEditorWritesTheTextAndEnablesSaving()
         Forms("备忘录管理").Open()
         MoveTo(AddMemo(130, 0, "输入", "1", 12))

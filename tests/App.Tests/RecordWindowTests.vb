@@ -256,6 +256,9 @@ Public Class RecordWindowTests
             DialogAnswers.Answer("Yes", If(keepLedger, "No", "Yes"))
             Ctl("账户名称管理", "Btn_删除").PerformClick()
             Assert.Null(AccountRow(name))
+            Dim lv As WinForm.ListView = Ctl("账户名称管理", "LstViewAccount")
+            Assert.Contains(lv.Current, lv.Rows)
+            Assert.Same(Tables("账户名称").Current.DataRow, lv.Current.Tag)
             Dim cmd As New SQLCommand With {.ConnectionName = "精英商务助理数据库", .CommandText = "Select Count(*) From {账户名称} Where [账户名称] = '" & quoted & "'"}
             Assert.Equal(0L, CLng(cmd.ExecuteScalar()))
             Assert.Equal(If(keepLedger, 2L, 0L), LedgerCount("[账户名称] = '" & quoted & "'"))
@@ -339,6 +342,21 @@ Public Class RecordWindowTests
         Finally
             Forms("往来关系管理").Close()
             Tables("往来关系").AllowEdit = False
+        End Try
+    End Sub
+
+    <Fact>
+    Sub RelationDeleteWithNoRowShownDeletesNothing()
+        Forms("系统导航窗口").Controls("Btn_往来关系").PerformClick()
+        Try
+            Tables("往来关系").Filter = "[关系名] = '无此关系'"
+            Ctl("往来关系管理", "Tbl_往来关系").Select()
+            DialogAnswers.Answer("Yes")
+            Ctl("往来关系管理", "Btn_删除").PerformClick()
+            Assert.False(DataTables("往来关系").HasChanges)
+        Finally
+            Tables("往来关系").Filter = ""
+            Forms("往来关系管理").Close()
         End Try
     End Sub
 

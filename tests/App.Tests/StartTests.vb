@@ -11,6 +11,7 @@ Public Class StartTests
         Assert.Equal("精英商务助理数据库", Vars("AppDBConnectName"))
         Assert.True(Forms("系统导航窗口").Opened)
         Assert.Contains("2.00 Build20250329", BaseMainForm.Text)
+        Assert.StartsWith(Vars("AppTitle") & "  ", BaseMainForm.Text)
         Assert.True(Functions.Execute("中文字母判断", "中"))
     End Sub
 
