@@ -32,19 +32,19 @@ Partial Public Module UserCode
             Exit Sub
         Else
             Stdt = "行政区域"
-            If CType(e.Sender, Foxtable.WinForm.ComboBox).Text = "" Then
+            If Comb_In.Text = "" Then
                 Comb_In.Items.Clear()
                 Comb_In.ComboList = DataTables(Stdt).GetComboListString("县市", "省 = " & "'" & ProValue & "'")
             Else
-                If Functions.Execute("中文字母判断", CType(e.Sender, Foxtable.WinForm.ComboBox).Text) = True Then
-                    Strsql = "[县市]  Like  '%" & Replace(CType(e.Sender, Foxtable.WinForm.ComboBox).Text, "'", "''") & "%' And [省] = '" & ProValue & "'"
+                If Functions.Execute("中文字母判断", Comb_In.Text) = True Then
+                    Strsql = "[县市]  Like  '%" & Replace(Comb_In.Text, "'", "''") & "%' And [省] = '" & ProValue & "'"
                 Else
                     ' Text that fails the 中文字母判断 check is turned into pinyin initials by GetPY,
                     ' then matched against the 市拼音首字母 column.
-                    Strsql = "[市拼音首字母]  Like  '%" & Replace(ChinesFunctions.GetPY(CType(e.Sender, Foxtable.WinForm.ComboBox).Text, True), "'", "''") & "%' And [省] = '" & ProValue & "'"
+                    Strsql = "[市拼音首字母]  Like  '%" & Replace(ChinesFunctions.GetPY(Comb_In.Text, True), "'", "''") & "%' And [省] = '" & ProValue & "'"
                 End If
-                CType(e.Sender, Foxtable.WinForm.ComboBox).Items.Clear()
-                CType(e.Sender, Foxtable.WinForm.ComboBox).ComboList = DataTables(Stdt).GetComboListString("县市", Strsql)
+                Comb_In.Items.Clear()
+                Comb_In.ComboList = DataTables(Stdt).GetComboListString("县市", Strsql)
             End If
         End If
     End Sub
@@ -117,17 +117,17 @@ Partial Public Module UserCode
             Exit Sub
         Else
             Stdt = "行政区域"
-            If CType(e.Sender, Foxtable.WinForm.ComboBox).Text = "" Then
+            If Comb_In.Text = "" Then
                 Comb_In.Items.Clear()
                 Comb_In.ComboList = DataTables(Stdt).GetComboListString("县市", "省 = " & "'" & ProValue & "'")
             Else
-                If Functions.Execute("中文字母判断", CType(e.Sender, Foxtable.WinForm.ComboBox).Text) = True Then
-                    Strsql = "[县市]  Like  '%" & Replace(CType(e.Sender, Foxtable.WinForm.ComboBox).Text, "'", "''") & "%' And [省] = '" & ProValue & "'"
+                If Functions.Execute("中文字母判断", Comb_In.Text) = True Then
+                    Strsql = "[县市]  Like  '%" & Replace(Comb_In.Text, "'", "''") & "%' And [省] = '" & ProValue & "'"
                 Else
-                    Strsql = "[市拼音首字母]  Like  '%" & Replace(ChinesFunctions.GetPY(CType(e.Sender, Foxtable.WinForm.ComboBox).Text, True), "'", "''") & "%' And [省] = '" & ProValue & "'"
+                    Strsql = "[市拼音首字母]  Like  '%" & Replace(ChinesFunctions.GetPY(Comb_In.Text, True), "'", "''") & "%' And [省] = '" & ProValue & "'"
                 End If
-                CType(e.Sender, Foxtable.WinForm.ComboBox).Items.Clear()
-                CType(e.Sender, Foxtable.WinForm.ComboBox).ComboList = DataTables(Stdt).GetComboListString("县市", Strsql)
+                Comb_In.Items.Clear()
+                Comb_In.ComboList = DataTables(Stdt).GetComboListString("县市", Strsql)
             End If
         End If
     End Sub
