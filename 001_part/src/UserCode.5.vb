@@ -232,8 +232,7 @@ Partial Public Module UserCode
             If l.Day > DateTime.DaysInMonth(l.Year, l.Month) Then
                 dtp.Value = Nothing
             Else
-                Dim d As New DateTime(l.Year, l.Month, l.Day)
-                dtp.Value = d
+                dtp.Value = New DateTime(l.Year, l.Month, l.Day)
             End If
             ' WriteValue pushes the picker value into its bound field now, instead of waiting for
             ' the picker to lose focus.
