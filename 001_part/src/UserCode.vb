@@ -80,23 +80,23 @@ Partial Public Module UserCode
 
     Public Sub Az2jE4VACXwpAuK19(ByVal e As Foxtable.ControlEventArgs)
         Dim tableName As String
-        Dim combo_省, combo_市 As ComboBox
+        Dim combo_公司地址省, combo_家庭地址省 As ComboBox
         tableName = "行政区域"
-        combo_省 = e.Form.Controls("Comb_公司地址省")
-        combo_市 = e.Form.Controls("Comb_家庭地址省")
+        combo_公司地址省 = e.Form.Controls("Comb_公司地址省")
+        combo_家庭地址省 = e.Form.Controls("Comb_家庭地址省")
         If Not DataTables.Contains(tableName) Then
             DataTables.Load(tableName)
             DataTables(tableName).LoadFilter = ""
             DataTables(tableName).Load()
             ' On first load, both province dropdowns get the full list.
-            combo_省.ComboList = DataTables("行政区域").GetComboListString(“省”, "", "_Identify") '默认不过滤
-            combo_市.ComboList = DataTables("行政区域").GetComboListString(“省”, "", "_Identify")
+            combo_公司地址省.ComboList = DataTables("行政区域").GetComboListString(“省”, "", "_Identify") '默认不过滤
+            combo_家庭地址省.ComboList = DataTables("行政区域").GetComboListString(“省”, "", "_Identify")
         Else
-            ' Once the table is loaded, the list is rebuilt only when nothing is selected, so an
-            ' existing choice is kept.
-            If combo_市.Value Is Nothing Then '采用Nothing对象
-                combo_市.Items.Clear()
-                combo_市.ComboList = DataTables("行政区域").GetComboListString(“省”, "", "_Identify")
+            ' Once the table is loaded, this box's list is rebuilt only when nothing is selected, so
+            ' an existing choice is kept (the company box's own handler does the same for it).
+            If combo_家庭地址省.Value Is Nothing Then '采用Nothing对象
+                combo_家庭地址省.Items.Clear()
+                combo_家庭地址省.ComboList = DataTables("行政区域").GetComboListString(“省”, "", "_Identify")
             End If
         End If
     End Sub
